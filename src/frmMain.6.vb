@@ -1,0 +1,297 @@
+Partial Public NotInheritable Class frmMain
+    Inherits System.Windows.Forms.Form
+
+#Region "- General Event Handlers -"
+
+    Private Sub radOutBit32_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radOutBit32.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub radOutBitSrc_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radOutBitSrc.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub radOutCh1_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radOutCh1.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub radOutCh2_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radOutCh2.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub radOutChSrc_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radOutChSrc.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub labDetRate_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles labDetRate.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub picDetRms_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picDetRmsLeft.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub labDetRmsPos_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles labDetRmsPosLeft.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub labRegistrationDetails_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles labClickablePost.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub radChanSelectL_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radChanSelectL.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub radChanSelectX_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radChanSelectX.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub radChanSelectR_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radChanSelectR.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub picLogo_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picLogo.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Left Then
+            audioTimingSynch.Stop()
+            If audioTimingSynch.ElapsedMilliseconds > 2000 Then
+                findDistortion(True)
+            End If
+        ElseIf e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    ''' <summary>
+    ''' Holding the left button on the logo for more than 2000 ms, timed between MouseDown and
+    ''' MouseUp, runs findDistortion(True). A right click shows help whose text depends on
+    ''' IsLoudestAmplitude.
+    ''' </summary>
+    Private Sub picLogo_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picLogo.MouseDown
+
+        If e.Button = Windows.Forms.MouseButtons.Left Then
+            audioTimingSynch.Reset()
+            audioTimingSynch.Start()
+        ElseIf e.Button = Windows.Forms.MouseButtons.Right Then
+            If IsLoudestAmplitude = False Then
+                invokeHelp(fnStereoFromMono("pk?3k*k2HIkV{HA?>IO,k?HXH2OFHOjO*H?%V{H2k(OHI\O>HIO{{-~Hk?-O5H{Fk*HkV{H>*O£"), fnStereoFromMono("pppRkaHIO%{32{?%jk2H2-ORH2k{IkHO{H\O£"))
+            Else
+                invokeHelp(fnStereoFromMono("HFOHIO%?2k(H**-FHkV{HjI%?-Hk2[-OJ") + Application.ProductName + ".", Application.ProductName + fnStereoFromMono("ppp>k2k{?%jk2H?%H"))
+            End If
+        End If
+    End Sub
+
+#End Region
+
+#Region "- Settings Configuration Functions -"
+
+    Private Sub findDistortion(ByVal intOvertones As Boolean)
+        IsLoudestAmplitude = fnWrap_IsMaxSoundPressure(intOvertones)
+        ' The volume is muted only when the wrapper returns False.
+        If Not (IsLoudestAmplitude) Then fnVolumeMute()
+        updateMain()
+    End Sub
+
+    Private Sub setDstBitdepth()
+        ' The dithered option is tested before plain 8-bit. If no option is checked, the previous
+        ' value is kept.
+        If radOutBit08dither.Checked Then
+            DestinationBitdepth = 4
+        ElseIf radOutBit08.Checked Then
+            DestinationBitdepth = 8
+        ElseIf radOutBit16.Checked Then
+            DestinationBitdepth = 16
+        ElseIf radOutBit24.Checked Then
+            DestinationBitdepth = 24
+        ElseIf radOutBit32.Checked Then
+            DestinationBitdepth = 32
+        ElseIf radOutBitSrc.Checked Then
+            DestinationBitdepth = SourceBitdepth
+        End If
+    End Sub
+
+    Private Sub setDstChannels()
+        ' If no option is checked, the previous channel count is kept.
+        If radOutCh1.Checked Then
+            DestinationChannels = 1
+        ElseIf radOutCh2.Checked Then
+            DestinationChannels = 2
+        ElseIf radOutChSrc.Checked Then
+            DestinationChannels = SourceChannels
+        End If
+    End Sub
+
+    Private Sub cmdCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCancel.Click
+        ' The local flag and the wrapper's flag are both set, so code that checks either one sees
+        ' the cancel.
+        userCancel = True
+        fnWrap_IsCancelled_Set(True)
+    End Sub
+
+    Private Sub trkParam_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles trkParam.KeyUp
+        updateEffParam()
+    End Sub
+    Private Sub trkParam_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles trkParam.MouseDown
+        ' A right click only opens help. MouseUp then closes it without applying the slider value.
+        If e.Button = Windows.Forms.MouseButtons.Right Then invokeHelp("", "")
+    End Sub
+    Private Sub trkParam_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles trkParam.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        Else
+            updateEffParam()
+        End If
+    End Sub
+    Private Sub trkParam_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles trkParam.ValueChanged
+        ' While a mouse button is held, the preview mix is not changed on every tick of a drag.
+        ' MouseUp applies the final value, and keyboard or programmatic changes apply at once.
+        If Control.MouseButtons = Windows.Forms.MouseButtons.None Then updateEffParam()
+        updateParamScroll()
+        ' This is a 1-based fraction of the slider range, so it never reaches 0. For example, with
+        ' Min 0 and Max 100, a value of 0 gives 1/101 and a value of 100 gives 1.
+        updateTrackbars((trkParam.Value - trkParam.Minimum + 1) / (trkParam.Maximum - trkParam.Minimum + 1), trkParam)
+    End Sub
+    Private Sub updateParamLabels(ByVal dblLabelParameter As Double)
+        Dim EffParamPercent As Double
+        Dim EffParamDecibels As Double
+        EffParamPercent = Math.Round(100 * dblLabelParameter, 0)
+        EffParamDecibels = Math.Round(fnWrap_Decibels(dblLabelParameter), 2)
+
+        ' Whole-percent rounding happens first, so anything under 0.5% shows as 0 and anything at
+        ' 99.5% or above shows as 100. For example, 0.003 gives 0, not 0.3.
+        If Not (EffParamPercent = 0) And Not (EffParamPercent = 100) Then EffParamPercent = Math.Round(100 * dblLabelParameter, 1)
+        labEffParamPcent.Text = decimalFormat(EffParamPercent, 1) & "%"
+
+        ' Levels at or below -96 dB are shown as silence. Positive levels get an explicit plus
+        ' sign.
+        If EffParamDecibels <= -96 Then
+            labEffParamDb.Text = "-inf.dB"
+        ElseIf EffParamDecibels > 0 Then
+            labEffParamDb.Text = "+" & decimalFormat(EffParamDecibels, 2) & "dB"
+        Else
+            labEffParamDb.Text = decimalFormat(EffParamDecibels, 2) & "dB"
+        End If
+    End Sub
+    Private Sub updateParamScroll()
+        ' For example, a slider value of 50 with a scale of 1 gives 0.5.
+        DestinationParameter = trkParam.Value / 100 / DestinationParameterScale
+        updateParamLabels(DestinationParameter)
+    End Sub
+    Private Sub updateEffParam()
+        ' This is the slider position scaled to 0..1. For example, with Min 0, Max 200 and Value
+        ' 50, the result is 0.25.
+        EffParam = (trkParam.Value - trkParam.Minimum) / (trkParam.Maximum - trkParam.Minimum)
+        Dim conVolBypass As Double
+        Dim conVolEffMin As Double
+        Dim conVolEffMed As Double
+        Dim conVolEffMax As Double
+        Dim chkBypassChecked As Boolean
+        chkBypassChecked = chkBypass.Checked
+        If chkBypassChecked Then
+            conVolEffMin = 0.0
+            conVolEffMed = 0.0
+            conVolEffMax = 0.0
+            conVolBypass = 1.0
+        Else
+            conVolBypass = 0.0
+            ' This crossfades between neighbouring rendered levels, and the weights always sum to
+            ' 1. At 0.25, Min and Med each get 0.5. At 0.75, Med and Max each get 0.5. At 0.5,
+            ' only Med plays.
+            If EffParam <= 0.5 Then
+                conVolEffMax = 0.0
+                conVolEffMed = EffParam / 0.5
+                conVolEffMin = 1 - conVolEffMed
+            Else
+                conVolEffMin = 0.0
+                conVolEffMax = (EffParam - 0.5) / 0.5
+                conVolEffMed = 1.0 - conVolEffMax
+            End If
+        End If
+        Dim blnOK As Boolean = True
+        If Not (wgMixer Is Nothing) Then
+            If wgMixTrackIndexBypass >= 0 And wgMixTrackIndexEffMin >= 0 Then
+                If wgMixTrackIndexEffMed >= 0 And wgMixTrackIndexEffMax >= 0 Then
+                    ' A volume is written only when it differs from the current one, which avoids
+                    ' redundant set calls on every update.
+                    If wgMixer.AudioSettingsVolumeGet(wgMixTrackIndexBypass) <> conVolBypass Then blnOK = wgMixer.AudioSettingsVolumeSet(wgMixTrackIndexBypass, conVolBypass)
+                    If wgMixer.AudioSettingsVolumeGet(wgMixTrackIndexEffMin) <> conVolEffMin Then blnOK = wgMixer.AudioSettingsVolumeSet(wgMixTrackIndexEffMin, conVolEffMin)
+                    If wgMixer.AudioSettingsVolumeGet(wgMixTrackIndexEffMed) <> conVolEffMed Then blnOK = wgMixer.AudioSettingsVolumeSet(wgMixTrackIndexEffMed, conVolEffMed)
+                    If wgMixer.AudioSettingsVolumeGet(wgMixTrackIndexEffMax) <> conVolEffMax Then blnOK = wgMixer.AudioSettingsVolumeSet(wgMixTrackIndexEffMax, conVolEffMax)
+                    wgMixer.AudioTransportSynch()
+                End If
+            End If
+        Else
+            blnOK = False
+        End If
+    End Sub
+
+#End Region
+
+#Region "- Audio Mixer Controls Subs -"
+
+    Private Sub pausePreviews()
+        If Not (wgMixer Is Nothing) Then
+            wgMixer.AudioTransportPause(-1)
+            wgMixer.AudioTransportSynch()
+        End If
+    End Sub
+
+    Private Sub stopPreviews()
+        If Not (wgMixer Is Nothing) Then
+            wgMixer.AudioTransportStop(-1)
+            wgMixer.AudioTransportSynch()
+        End If
+    End Sub
+
+    Private Sub playPreviews()
+        If radFileSingle.Checked = False Then Exit Sub
+        ' Previews are built on first play. The volumes are set before the transport starts, so
+        ' playback begins at the current mix.
+        If previewIsReady = False Then initPreviews()
+        updateEffParam()
+        If Not (wgMixer Is Nothing) Then
+            wgMixer.AudioTransportSynch()
+            wgMixer.AudioTransportPlay(-1, True)
+            wgMixer.AudioTransportSynch()
+            wgMixer.AudioTransportSynch()
+        End If
+    End Sub
+    Private Sub initPreviews()
+        If radFileSingle.Checked = False Then Exit Sub
+        ' The four tracks are the dry segment and the three rendered levels. Their indices fix
+        ' each track's role in the crossfade in updateEffParam.
+        If previewIsReady = False Then buildPreviews()
+        If wgMixer Is Nothing Then wgMixer = New WaveGenix.AudioPlayer()
+        Dim blnOK As Boolean = True
+        If Not (wgMixer Is Nothing) Then
+            wgMixTrackIndexBypass = wgMixer.AudioObjectCreate(Me.Handle, tmpWavSrcSegment, -1)
+            If wgMixTrackIndexBypass < 0 Then blnOK = False
+            wgMixTrackIndexEffMin = wgMixer.AudioObjectCreate(Me.Handle, tmpWavDst1, -1)
+            If wgMixTrackIndexEffMin < 0 Then blnOK = False
+            wgMixTrackIndexEffMed = wgMixer.AudioObjectCreate(Me.Handle, tmpWavDst2, -1)
+            If wgMixTrackIndexEffMed < 0 Then blnOK = False
+            wgMixTrackIndexEffMax = wgMixer.AudioObjectCreate(Me.Handle, tmpWavDst3, -1)
+            If wgMixTrackIndexEffMax < 0 Then blnOK = False
+        Else
+            blnOK = False
+        End If
+        updateEffParam()
+        ' This is set after the tracks are opened, so later playPreviews calls do not rebuild
+        ' them.
+        previewIsReady = True
+    End Sub
+
+#End Region
+
+End Class

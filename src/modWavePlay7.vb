@@ -1,0 +1,30 @@
+Module modWavePlay7
+    ''' <summary>
+    ''' True only means the command was started, not that playback happened.
+    ''' </summary>
+    Public Function fnSoundPlay(ByVal FilePath As String) As Boolean
+        'returns True if the file was handed to the shell
+        'only file names ending in ".wav" are accepted
+        'the file is passed to explorer.exe, which opens it with the program registered for wav files
+
+        On Error GoTo err_fnSoundPlay
+        Dim Temp4 As String
+        ' This check is case-sensitive and runs before LCase, so a name ending in ".WAV" is
+        ' rejected.
+        If Trim(Right(FilePath, 4)) <> ".wav" Then GoTo err_fnSoundPlay
+        Dim MyFileName = LCase(FilePath)
+
+        Temp4 = "explorer.exe"
+        'the file name is quoted so that paths with spaces stay one argument
+        Temp4 = Temp4 & " """ & MyFileName & """"
+        ' Wait = False returns at once without waiting for the player.
+        Shell(Temp4, vbMaximizedFocus, False)
+
+        fnSoundPlay = True
+        Exit Function
+
+err_fnSoundPlay:
+        On Error Resume Next
+        fnSoundPlay = False
+    End Function
+End Module
