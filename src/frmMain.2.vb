@@ -643,6 +643,43 @@ Partial Public NotInheritable Class frmMain
 
 	End Sub
 
+	''' <summary>
+	''' Returns the largest value of the array, or 0 for an empty array.
+	''' </summary>
+	Private Function findMaxDouble(ByRef values() As Double) As Double
+		If values Is Nothing OrElse values.Length = 0 Then Return 0
+		Dim maxValue As Double = values(0)
+		For Each value As Double In values
+			If value > maxValue Then maxValue = value
+		Next
+		Return maxValue
+	End Function
+
+	''' <summary>
+	''' Puts the source detail labels and RMS markers back as the designer has them.
+	''' </summary>
+	Private Sub resetDetLabels()
+		labDetLength.Text = "0:00:00.0000"
+		labDetRmsLeft.Text = "Left: -inf. dB = 0 %"
+		labDetRmsRight.Text = "Right: -inf. dB = 0 %"
+		labDetRmsPosLeft.Location = New Point(19, 18)
+		labDetRmsPosRight.Location = New Point(19, 37)
+		labDetBitdepth.Text = "No bits"
+		labDetChannels.Text = "No channels"
+		labDetRate.Text = "No samples"
+		positionDepthChanRate()
+	End Sub
+
+	''' <summary>
+	''' Spreads the depth, channels and rate labels evenly across their frame, in that order.
+	''' </summary>
+	Private Sub positionDepthChanRate()
+		Dim gap As Integer = (fraSrcBitChanRate.Width - labDetBitdepth.Width - labDetChannels.Width - labDetRate.Width) \ 4
+		labDetBitdepth.Left = gap
+		labDetChannels.Left = labDetBitdepth.Right + gap
+		labDetRate.Left = labDetChannels.Right + gap
+	End Sub
+
 	Private Sub cmdOpenFile_Click(sender As Object, e As EventArgs) Handles cmdOpenFile.Click
 
 		Dim tmpOpenPath As String = arrayPathOpen(0)

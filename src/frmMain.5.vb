@@ -315,6 +315,51 @@ Partial Public NotInheritable Class frmMain
     End Sub
 
     ''' <summary>
+    ''' Fills the interface advice panel with the advice for the effect frame now shown.
+    ''' </summary>
+    Private Sub setAdvicePanel(ByVal panelEffect As udtEffect)
+        Select Case panelEffect
+            Case udtEffect.a_Limiter
+                labAdviceHeader1.Text = "Spike limiting"
+                labAdviceHeader2.Text = "Tames the highest peaks of your audio"
+                labAdviceBody.Text = "The limiter holds your loudest peaks under the level you choose and leaves the rest of the signal alone. Set the slider just under the peaks you want to tame, and listen for the transients: a level set too low squashes the attack of drums and plucked strings."
+            Case udtEffect.b_Booster
+                labAdviceHeader1.Text = "Amp boosting / cutting"
+                labAdviceHeader2.Text = "Makes your whole track louder or quieter"
+                labAdviceBody.Text = "The amp changes the volume of the whole signal by the same amount. Below 100% it cuts, above it boosts. A boost can push the loudest peaks into distortion, so keep an ear on the louder parts of your track."
+            Case udtEffect.f_Noisegate
+                labAdviceHeader1.Text = "Noise reduction"
+                labAdviceHeader2.Text = "Quietens hiss and hum between the notes"
+                labAdviceBody.Text = "The gate turns down the quiet signals that sit under your music, such as hiss in the gaps. Raise the slider to catch louder noise, but listen to the tails of notes: a gate set too high cuts them short."
+            Case udtEffect.g_Targeter
+                labAdviceHeader1.Text = "RMS targeting"
+                labAdviceHeader2.Text = "Brings your track to the loudness you choose"
+                labAdviceBody.Text = "The targeter lifts or lowers the average loudness of your track, its RMS, towards the level you set, while keeping the peaks in check. Higher settings give a louder, denser sound, and lower ones keep more of the dynamics."
+            Case udtEffect.i_Widener
+                labAdviceHeader1.Text = "Soundstage manipulation"
+                labAdviceHeader2.Text = "Widens or narrows your stereo image"
+                labAdviceBody.Text = "The widener spreads the left and right channels apart for a bigger soundstage, or draws them together towards mono. It always works on both channels. Check your mix in mono too, as a very wide image can lose body there."
+            Case udtEffect.j_Clipper
+                labAdviceHeader1.Text = "Peak saturation"
+                labAdviceHeader2.Text = "Adds growl by rounding off the peaks"
+                labAdviceBody.Text = "The clipper saturates the loudest parts of the signal for a warmer, more aggressive edge. A little goes a long way: raise the slider slowly and stop when the growl starts to sound like damage."
+            Case udtEffect.k_TapeSim
+                labAdviceHeader1.Text = "Analogue simulation"
+                labAdviceHeader2.Text = "Gives digital audio the warmth of tape"
+                labAdviceBody.Text = "The tape simulation models the gentle compression and colour of analogue tape, softening the harsh edges of a digital recording. Raise the slider for a warmer, more magnetic sound."
+            Case udtEffect.l_Reverb
+                labAdviceHeader1.Text = "Analogue reverb"
+                labAdviceHeader2.Text = "Places your audio in a room"
+                labAdviceBody.Text = "The reverb adds the reflections of a space around your audio, from a small room to a large hall. It always works on both channels. Higher settings give a longer, thicker tail, so listen that the words and notes stay clear."
+            Case udtEffect.m_Dither
+                labAdviceHeader1.Text = "Bit dithering"
+                labAdviceHeader2.Text = "Smooths the tails when the bit depth drops"
+                labAdviceBody.Text = "Dithering adds a carefully shaped noise that hides the distortion of bit reduction in quiet tails. Use it when you save at a lower bit depth, and raise the slider until the tails fade smoothly without too much hiss."
+        End Select
+        labAdviceFooter.Text = "Press PLAY to preview, then move the slider to taste."
+    End Sub
+
+    ''' <summary>
     ''' Moves each channel's RMS marker so it is centred on the matching point of its bar.
     ''' </summary>
     Private Sub setRmsBarValue(ByVal dblRmsPcentL As Double, ByVal dblRmsPcentR As Double)

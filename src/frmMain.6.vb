@@ -96,11 +96,40 @@ Partial Public NotInheritable Class frmMain
 
 #Region "- Settings Configuration Functions -"
 
+    Private Sub frmMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        ' Reads the stored registration state without a dialog.
+        findDistortion(False)
+    End Sub
+
     Private Sub findDistortion(ByVal intOvertones As Boolean)
         IsLoudestAmplitude = fnWrap_IsMaxSoundPressure(intOvertones)
         ' The volume is muted only when the wrapper returns False.
         If Not (IsLoudestAmplitude) Then fnVolumeMute()
         updateMain()
+    End Sub
+
+    ''' <summary>
+    ''' Shows the registration state read by findDistortion in the caption, then sets the effect
+    ''' interface again so the chosen frame stands in the template's place.
+    ''' </summary>
+    Private Sub updateMain()
+        If IsLoudestAmplitude Then
+            Me.Text = Application.ProductName & " " & Application.ProductVersion & " - registered"
+        Else
+            Me.Text = Application.ProductName & " " & Application.ProductVersion & " - unregistered"
+        End If
+        setInterface()
+    End Sub
+
+    Private Sub setChannelToModify()
+        ' Negative is the left channel, 0 both and positive the right, as applyProcessing reads it.
+        If radChanSelectL.Checked Then
+            SelectedChannel = -1
+        ElseIf radChanSelectX.Checked Then
+            SelectedChannel = 0
+        ElseIf radChanSelectR.Checked Then
+            SelectedChannel = 1
+        End If
     End Sub
 
     Private Sub setDstBitdepth()
@@ -252,6 +281,22 @@ Partial Public NotInheritable Class frmMain
             wgMixer.AudioTransportStop(-1)
             wgMixer.AudioTransportSynch()
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Stops the player, removes the preview's temporary files and lets go of the player and its
+    ''' tracks, so that initPreviews opens new ones.
+    ''' </summary>
+    Private Sub killPreviews()
+        stopPreviews()
+        wgMixer = Nothing
+        wgMixTrackIndexBypass = -1
+        wgMixTrackIndexEffMin = -1
+        wgMixTrackIndexEffMed = -1
+        wgMixTrackIndexEffMax = -1
+        For Each tmpWav As String In New String() {tmpWavSrcSegment, tmpWavDst1, tmpWavDst2, tmpWavDst3}
+            If tmpWav <> "" AndAlso System.IO.File.Exists(tmpWav) Then System.IO.File.Delete(tmpWav)
+        Next
     End Sub
 
     Private Sub playPreviews()

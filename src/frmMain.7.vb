@@ -63,22 +63,22 @@ Partial Public NotInheritable Class frmMain
             ' The untouched comparison clip is cut from the same double-length segment with the
             ' same centre and length, so it lines up in time with the three processed clips.
             dblReturn = fnWrap_FileSegment(Me, tmpProcessed, 0.5, prevLenSeconds, tmpWavSrcSegment, intBitdepth, intChannels)
-            ' Amplify picks its effect per setting: values up to 1.0 use finisAmplify and values
-            ' above use fadeOut. The low and high previews may therefore run different effects.
+            ' Amplify picks its effect per setting: values up to 1.0 use c_Decreaser and values
+            ' above use b_Booster. The low and high previews may therefore run different effects.
             If (dblParamMin <= 1.0#) Then
-                applyProcessing(tmpProcessed, udtEffect.finisAmplify, dblParamMin, tmpWavDst1, intBitdepth, intChannels, prgFileProcess)
+                applyProcessing(tmpProcessed, udtEffect.c_Decreaser, dblParamMin, tmpWavDst1, intBitdepth, intChannels, prgFileProcess)
             Else
-                applyProcessing(tmpProcessed, udtEffect.fadeOut, dblParamMin, tmpWavDst1, intBitdepth, intChannels, prgFileProcess)
+                applyProcessing(tmpProcessed, udtEffect.b_Booster, dblParamMin, tmpWavDst1, intBitdepth, intChannels, prgFileProcess)
             End If
             If (dblParamMid <= 1.0#) Then
-                applyProcessing(tmpProcessed, udtEffect.finisAmplify, dblParamMid, tmpWavDst2, intBitdepth, intChannels, prgFileProcess)
+                applyProcessing(tmpProcessed, udtEffect.c_Decreaser, dblParamMid, tmpWavDst2, intBitdepth, intChannels, prgFileProcess)
             Else
-                applyProcessing(tmpProcessed, udtEffect.fadeOut, dblParamMid, tmpWavDst2, intBitdepth, intChannels, prgFileProcess)
+                applyProcessing(tmpProcessed, udtEffect.b_Booster, dblParamMid, tmpWavDst2, intBitdepth, intChannels, prgFileProcess)
             End If
             If (dblParamMax <= 1.0#) Then
-                applyProcessing(tmpProcessed, udtEffect.finisAmplify, dblParamMax, tmpWavDst3, intBitdepth, intChannels, prgFileProcess)
+                applyProcessing(tmpProcessed, udtEffect.c_Decreaser, dblParamMax, tmpWavDst3, intBitdepth, intChannels, prgFileProcess)
             Else
-                applyProcessing(tmpProcessed, udtEffect.fadeOut, dblParamMax, tmpWavDst3, intBitdepth, intChannels, prgFileProcess)
+                applyProcessing(tmpProcessed, udtEffect.b_Booster, dblParamMax, tmpWavDst3, intBitdepth, intChannels, prgFileProcess)
             End If
             ' Each output is trimmed into tmpProcessed and then copied back under its own name, so
             ' no call reads and writes the same path. This overwrites tmpProcessed, so it must
@@ -97,9 +97,9 @@ Partial Public NotInheritable Class frmMain
 
         If (fraIfaceClipper.Visible = True) Then
             dblReturn = fnWrap_FileSegment(Me, tmpProcessed, 0.5, prevLenSeconds, tmpWavSrcSegment, intBitdepth, intChannels)
-            applyProcessing(tmpProcessed, udtEffect.finisClipper, dblParamMin, tmpWavDst1, intBitdepth, intChannels, prgFileProcess)
-            applyProcessing(tmpProcessed, udtEffect.finisClipper, dblParamMid, tmpWavDst2, intBitdepth, intChannels, prgFileProcess)
-            applyProcessing(tmpProcessed, udtEffect.finisClipper, dblParamMax, tmpWavDst3, intBitdepth, intChannels, prgFileProcess)
+            applyProcessing(tmpProcessed, udtEffect.j_Clipper, dblParamMin, tmpWavDst1, intBitdepth, intChannels, prgFileProcess)
+            applyProcessing(tmpProcessed, udtEffect.j_Clipper, dblParamMid, tmpWavDst2, intBitdepth, intChannels, prgFileProcess)
+            applyProcessing(tmpProcessed, udtEffect.j_Clipper, dblParamMax, tmpWavDst3, intBitdepth, intChannels, prgFileProcess)
             dblReturn = fnWrap_FileSegment(Me, tmpWavDst1, 0.5, prevLenSeconds, tmpProcessed, intBitdepth, intChannels)
             dblReturn = fnWrap_FileSegment(Me, tmpProcessed, 0.5, prevLenSeconds, tmpWavDst1, intBitdepth, intChannels)
             dblReturn = fnWrap_FileSegment(Me, tmpWavDst2, 0.5, prevLenSeconds, tmpProcessed, intBitdepth, intChannels)
@@ -112,9 +112,9 @@ Partial Public NotInheritable Class frmMain
 
         If (fraIfaceDither.Visible = True) Then
             dblReturn = fnWrap_FileSegment(Me, tmpProcessed, 0.5, prevLenSeconds, tmpWavSrcSegment, intBitdepth, intChannels)
-            applyProcessing(tmpProcessed, udtEffect.finisDithering, dblParamMin, tmpWavDst1, intBitdepth, intChannels, prgFileProcess)
-            applyProcessing(tmpProcessed, udtEffect.finisDithering, dblParamMid, tmpWavDst2, intBitdepth, intChannels, prgFileProcess)
-            applyProcessing(tmpProcessed, udtEffect.finisDithering, dblParamMax, tmpWavDst3, intBitdepth, intChannels, prgFileProcess)
+            applyProcessing(tmpProcessed, udtEffect.m_Dither, dblParamMin, tmpWavDst1, intBitdepth, intChannels, prgFileProcess)
+            applyProcessing(tmpProcessed, udtEffect.m_Dither, dblParamMid, tmpWavDst2, intBitdepth, intChannels, prgFileProcess)
+            applyProcessing(tmpProcessed, udtEffect.m_Dither, dblParamMax, tmpWavDst3, intBitdepth, intChannels, prgFileProcess)
             dblReturn = fnWrap_FileSegment(Me, tmpWavDst1, 0.5, prevLenSeconds, tmpProcessed, intBitdepth, intChannels)
             dblReturn = fnWrap_FileSegment(Me, tmpProcessed, 0.5, prevLenSeconds, tmpWavDst1, intBitdepth, intChannels)
             dblReturn = fnWrap_FileSegment(Me, tmpWavDst2, 0.5, prevLenSeconds, tmpProcessed, intBitdepth, intChannels)
@@ -127,9 +127,9 @@ Partial Public NotInheritable Class frmMain
 
         If (fraIfaceReverb.Visible = True) Then
             dblReturn = fnWrap_FileSegment(Me, tmpProcessed, 0.5, prevLenSeconds, tmpWavSrcSegment, intBitdepth, intChannels)
-            applyProcessing(tmpProcessed, udtEffect.simpleReverb, dblParamMin, tmpWavDst1, intBitdepth, intChannels, prgFileProcess)
-            applyProcessing(tmpProcessed, udtEffect.simpleReverb, dblParamMid, tmpWavDst2, intBitdepth, intChannels, prgFileProcess)
-            applyProcessing(tmpProcessed, udtEffect.simpleReverb, dblParamMax, tmpWavDst3, intBitdepth, intChannels, prgFileProcess)
+            applyProcessing(tmpProcessed, udtEffect.l_Reverb, dblParamMin, tmpWavDst1, intBitdepth, intChannels, prgFileProcess)
+            applyProcessing(tmpProcessed, udtEffect.l_Reverb, dblParamMid, tmpWavDst2, intBitdepth, intChannels, prgFileProcess)
+            applyProcessing(tmpProcessed, udtEffect.l_Reverb, dblParamMax, tmpWavDst3, intBitdepth, intChannels, prgFileProcess)
             dblReturn = fnWrap_FileSegment(Me, tmpWavDst1, 0.5, prevLenSeconds, tmpProcessed, intBitdepth, intChannels)
             dblReturn = fnWrap_FileSegment(Me, tmpProcessed, 0.5, prevLenSeconds, tmpWavDst1, intBitdepth, intChannels)
             dblReturn = fnWrap_FileSegment(Me, tmpWavDst2, 0.5, prevLenSeconds, tmpProcessed, intBitdepth, intChannels)
@@ -142,9 +142,9 @@ Partial Public NotInheritable Class frmMain
 
         If (fraIfaceLimit.Visible = True) Then
             dblReturn = fnWrap_FileSegment(Me, tmpProcessed, 0.5, prevLenSeconds, tmpWavSrcSegment, intBitdepth, intChannels)
-            applyProcessing(tmpProcessed, udtEffect.flatLimit, dblParamMin, tmpWavDst1, intBitdepth, intChannels, prgFileProcess)
-            applyProcessing(tmpProcessed, udtEffect.flatLimit, dblParamMid, tmpWavDst2, intBitdepth, intChannels, prgFileProcess)
-            applyProcessing(tmpProcessed, udtEffect.flatLimit, dblParamMax, tmpWavDst3, intBitdepth, intChannels, prgFileProcess)
+            applyProcessing(tmpProcessed, udtEffect.a_Limiter, dblParamMin, tmpWavDst1, intBitdepth, intChannels, prgFileProcess)
+            applyProcessing(tmpProcessed, udtEffect.a_Limiter, dblParamMid, tmpWavDst2, intBitdepth, intChannels, prgFileProcess)
+            applyProcessing(tmpProcessed, udtEffect.a_Limiter, dblParamMax, tmpWavDst3, intBitdepth, intChannels, prgFileProcess)
             dblReturn = fnWrap_FileSegment(Me, tmpWavDst1, 0.5, prevLenSeconds, tmpProcessed, intBitdepth, intChannels)
             dblReturn = fnWrap_FileSegment(Me, tmpProcessed, 0.5, prevLenSeconds, tmpWavDst1, intBitdepth, intChannels)
             dblReturn = fnWrap_FileSegment(Me, tmpWavDst2, 0.5, prevLenSeconds, tmpProcessed, intBitdepth, intChannels)
@@ -157,9 +157,9 @@ Partial Public NotInheritable Class frmMain
 
         If (fraIfaceNoise.Visible = True) Then
             dblReturn = fnWrap_FileSegment(Me, tmpProcessed, 0.5, prevLenSeconds, tmpWavSrcSegment, intBitdepth, intChannels)
-            applyProcessing(tmpProcessed, udtEffect.finisAmplifyNoise, dblParamMin, tmpWavDst1, intBitdepth, intChannels, prgFileProcess)
-            applyProcessing(tmpProcessed, udtEffect.finisAmplifyNoise, dblParamMid, tmpWavDst2, intBitdepth, intChannels, prgFileProcess)
-            applyProcessing(tmpProcessed, udtEffect.finisAmplifyNoise, dblParamMax, tmpWavDst3, intBitdepth, intChannels, prgFileProcess)
+            applyProcessing(tmpProcessed, udtEffect.f_Noisegate, dblParamMin, tmpWavDst1, intBitdepth, intChannels, prgFileProcess)
+            applyProcessing(tmpProcessed, udtEffect.f_Noisegate, dblParamMid, tmpWavDst2, intBitdepth, intChannels, prgFileProcess)
+            applyProcessing(tmpProcessed, udtEffect.f_Noisegate, dblParamMax, tmpWavDst3, intBitdepth, intChannels, prgFileProcess)
             dblReturn = fnWrap_FileSegment(Me, tmpWavDst1, 0.5, prevLenSeconds, tmpProcessed, intBitdepth, intChannels)
             dblReturn = fnWrap_FileSegment(Me, tmpProcessed, 0.5, prevLenSeconds, tmpWavDst1, intBitdepth, intChannels)
             dblReturn = fnWrap_FileSegment(Me, tmpWavDst2, 0.5, prevLenSeconds, tmpProcessed, intBitdepth, intChannels)
@@ -172,9 +172,9 @@ Partial Public NotInheritable Class frmMain
 
         If (fraIfaceRMS.Visible = True) Then
             dblReturn = fnWrap_FileSegment(Me, tmpProcessed, 0.5, prevLenSeconds, tmpWavSrcSegment, intBitdepth, intChannels)
-            applyProcessing(tmpProcessed, udtEffect.finisRMS, dblParamMin, tmpWavDst1, intBitdepth, intChannels, prgFileProcess)
-            applyProcessing(tmpProcessed, udtEffect.finisRMS, dblParamMid, tmpWavDst2, intBitdepth, intChannels, prgFileProcess)
-            applyProcessing(tmpProcessed, udtEffect.finisRMS, dblParamMax, tmpWavDst3, intBitdepth, intChannels, prgFileProcess)
+            applyProcessing(tmpProcessed, udtEffect.g_Targeter, dblParamMin, tmpWavDst1, intBitdepth, intChannels, prgFileProcess)
+            applyProcessing(tmpProcessed, udtEffect.g_Targeter, dblParamMid, tmpWavDst2, intBitdepth, intChannels, prgFileProcess)
+            applyProcessing(tmpProcessed, udtEffect.g_Targeter, dblParamMax, tmpWavDst3, intBitdepth, intChannels, prgFileProcess)
             dblReturn = fnWrap_FileSegment(Me, tmpWavDst1, 0.5, prevLenSeconds, tmpProcessed, intBitdepth, intChannels)
             dblReturn = fnWrap_FileSegment(Me, tmpProcessed, 0.5, prevLenSeconds, tmpWavDst1, intBitdepth, intChannels)
             dblReturn = fnWrap_FileSegment(Me, tmpWavDst2, 0.5, prevLenSeconds, tmpProcessed, intBitdepth, intChannels)
@@ -187,9 +187,9 @@ Partial Public NotInheritable Class frmMain
 
         If (fraIfaceWarmth.Visible = True) Then
             dblReturn = fnWrap_FileSegment(Me, tmpProcessed, 0.5, prevLenSeconds, tmpWavSrcSegment, intBitdepth, intChannels)
-            applyProcessing(tmpProcessed, udtEffect.finisWarmth, dblParamMin, tmpWavDst1, intBitdepth, intChannels, prgFileProcess)
-            applyProcessing(tmpProcessed, udtEffect.finisWarmth, dblParamMid, tmpWavDst2, intBitdepth, intChannels, prgFileProcess)
-            applyProcessing(tmpProcessed, udtEffect.finisWarmth, dblParamMax, tmpWavDst3, intBitdepth, intChannels, prgFileProcess)
+            applyProcessing(tmpProcessed, udtEffect.k_TapeSim, dblParamMin, tmpWavDst1, intBitdepth, intChannels, prgFileProcess)
+            applyProcessing(tmpProcessed, udtEffect.k_TapeSim, dblParamMid, tmpWavDst2, intBitdepth, intChannels, prgFileProcess)
+            applyProcessing(tmpProcessed, udtEffect.k_TapeSim, dblParamMax, tmpWavDst3, intBitdepth, intChannels, prgFileProcess)
             dblReturn = fnWrap_FileSegment(Me, tmpWavDst1, 0.5, prevLenSeconds, tmpProcessed, intBitdepth, intChannels)
             dblReturn = fnWrap_FileSegment(Me, tmpProcessed, 0.5, prevLenSeconds, tmpWavDst1, intBitdepth, intChannels)
             dblReturn = fnWrap_FileSegment(Me, tmpWavDst2, 0.5, prevLenSeconds, tmpProcessed, intBitdepth, intChannels)
@@ -202,9 +202,9 @@ Partial Public NotInheritable Class frmMain
 
         If (fraIfaceWidth.Visible = True) Then
             dblReturn = fnWrap_FileSegment(Me, tmpProcessed, 0.5, prevLenSeconds, tmpWavSrcSegment, intBitdepth, intChannels)
-            applyProcessing(tmpProcessed, udtEffect.finisWidth, dblParamMin, tmpWavDst1, intBitdepth, intChannels, prgFileProcess)
-            applyProcessing(tmpProcessed, udtEffect.finisWidth, dblParamMid, tmpWavDst2, intBitdepth, intChannels, prgFileProcess)
-            applyProcessing(tmpProcessed, udtEffect.finisWidth, dblParamMax, tmpWavDst3, intBitdepth, intChannels, prgFileProcess)
+            applyProcessing(tmpProcessed, udtEffect.i_Widener, dblParamMin, tmpWavDst1, intBitdepth, intChannels, prgFileProcess)
+            applyProcessing(tmpProcessed, udtEffect.i_Widener, dblParamMid, tmpWavDst2, intBitdepth, intChannels, prgFileProcess)
+            applyProcessing(tmpProcessed, udtEffect.i_Widener, dblParamMax, tmpWavDst3, intBitdepth, intChannels, prgFileProcess)
             dblReturn = fnWrap_FileSegment(Me, tmpWavDst1, 0.5, prevLenSeconds, tmpProcessed, intBitdepth, intChannels)
             dblReturn = fnWrap_FileSegment(Me, tmpProcessed, 0.5, prevLenSeconds, tmpWavDst1, intBitdepth, intChannels)
             dblReturn = fnWrap_FileSegment(Me, tmpWavDst2, 0.5, prevLenSeconds, tmpProcessed, intBitdepth, intChannels)
@@ -427,10 +427,10 @@ Partial Public NotInheritable Class frmMain
     Private Sub scrPreviewLocation_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles scrPreviewLocation.ValueChanged
         Dim dblParam As Double
         ' setPrevLocCentre ends in setInterface, which can move trkParam. The user's parameter
-        ' position is saved here and put back afterwards.
+        ' position is saved here and put back afterwards, inside the range setInterface left.
         dblParam = trkParam.Value
         setPrevLocCentre()
-        trkParam.Value = CInt(dblParam)
+        trkParam.Value = Math.Max(trkParam.Minimum, Math.Min(trkParam.Maximum, CInt(dblParam)))
     End Sub
 
     Private Sub chkBypass_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkBypass.CheckedChanged

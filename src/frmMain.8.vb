@@ -32,6 +32,32 @@ Partial Public Class frmMain
     Private toolTipMain As New ToolTip
 
     ''' <summary>
+    ''' Shows the help text with its title beside the mouse pointer; an empty text shows nothing.
+    ''' </summary>
+    Private Sub invokeHelp(ByVal helpText As String, ByVal helpTitle As String)
+        If helpText = "" Then Exit Sub
+        toolTipMain.ToolTipTitle = helpTitle
+        toolTipMain.Show(helpText, Me, Me.PointToClient(Control.MousePosition) + New Size(16, 16))
+    End Sub
+
+    Private Sub revokeHelp()
+        toolTipMain.Hide(Me)
+        toolTipMain.ToolTipTitle = ""
+    End Sub
+
+    Private Sub chkBypass_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles chkBypass.MouseDown
+        If e.Button = MouseButtons.Right Then
+            invokeHelp("Tick this box to hear your original audio without the effect, so you can compare the two while the preview plays.", "Bypass the effect...")
+        End If
+    End Sub
+
+    Private Sub chkBypass_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles chkBypass.MouseUp
+        If e.Button = MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+
+    ''' <summary>
     ''' Right-button help follows one pattern on every control: the text shows on MouseDown and
     ''' revokeHelp removes it on MouseUp. Both handlers check for the right button, so a left click
     ''' on the same control is left alone.
