@@ -388,6 +388,11 @@ Partial Public NotInheritable Class frmMain
 
 	End Sub
 
+	Private Sub labOpenFile_TextChanged(sender As Object, e As EventArgs) Handles labOpenFile.TextChanged
+		' Every change of the source label analyses the source it names, or clears the analysis.
+		doDetection(SourceFilename)
+	End Sub
+
 	Private Sub doDetection(FilePath As String)
 
 		resetDetLabels()

@@ -13,13 +13,13 @@ Partial Public NotInheritable Class frmMain
             Dim fpsSave As String = folPathSave
             Dim strFilename As String
             fpsRoot = Trim(fpsRoot)
-            If Not Strings.Right(fpsRoot, 1) = "\" Then fpsRoot &= "\"
+            If Not Strings.Right(fpsRoot, 1) = IO.Path.DirectorySeparatorChar Then fpsRoot &= IO.Path.DirectorySeparatorChar
             ' This takes the last folder name of the source root. For example,
             ' "D:\Music\Album\" reversed is "\mublA\cisuM\:D", the next backslash is at
             ' position 7, and the first six characters reversed give "Album\".
             Dim rmpRoot As String = StrReverse(fpsRoot)
-            If InStr(2, rmpRoot, "\") > 1 Then
-                rmpRoot = Strings.Left(rmpRoot, InStr(2, rmpRoot, "\") - 1)
+            If InStr(2, rmpRoot, IO.Path.DirectorySeparatorChar) > 1 Then
+                rmpRoot = Strings.Left(rmpRoot, InStr(2, rmpRoot, IO.Path.DirectorySeparatorChar) - 1)
                 rmpRoot = StrReverse(rmpRoot)
             Else
                 rmpRoot = ""
@@ -29,7 +29,7 @@ Partial Public NotInheritable Class frmMain
             ' becomes "root_C_drive\".
             If Len(rmpRoot) <= 3 Then rmpRoot = "root_" & Strings.Left(fpsRoot, 1) & "_drive\"
             fpsSave = Trim(fpsSave)
-            If Not Strings.Right(fpsSave, 1) = "\" Then fpsSave &= "\"
+            If Not Strings.Right(fpsSave, 1) = IO.Path.DirectorySeparatorChar Then fpsSave &= IO.Path.DirectorySeparatorChar
             fpsSave &= rmpRoot
             arrayPathOpen = buildDirectoryList(folPathOpen, True, "*.*", chkBatchSubs.Checked, False)
             ' These arrays are sized for the whole listing and filled from counters that start
@@ -225,6 +225,14 @@ batch_abort:
     End Sub
 
     Private Sub interfacesEnabled(ByVal IsEnabled As Boolean)
+        ' Disables what would change the processing of the files still to come; Cancel stays usable.
+        fraFileMode.Enabled = IsEnabled
+        fraInterfaceSelect.Enabled = IsEnabled
+        fraChannelSelect.Enabled = IsEnabled AndAlso Not (radInterfaceWidth.Checked Or radInterfaceReverb.Checked)
+        fraDstBitdepth.Enabled = IsEnabled
+        fraDstChannels.Enabled = IsEnabled
+        cmdOpenFolder.Enabled = IsEnabled
+        cmdSaveFolder.Enabled = IsEnabled
     End Sub
 
     Private Sub doProcess(ByVal SoundFxType As udtEffect, ByVal SoundFxParameter As Double)
