@@ -1,4 +1,5 @@
 Imports System.Reflection
+Imports System.Linq
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
@@ -47,3 +48,26 @@ Public Module TestHelpers
     End Sub
 
 End Module
+
+''' <summary>
+''' Runs an action of the program that ends in message boxes, closing each box as it opens (a
+''' closed box answers neither Yes nor OK). whileRunning runs once, at the first moment the
+''' program lets events through.
+''' </summary>
+Public Class DialogCloser
+    Public Shared Function Run(action As Action, Optional whileRunning As Action = Nothing) As Integer
+        Dim closed As Integer = 0
+        Using timer As New Timer With {.Interval = 10}
+            AddHandler timer.Tick, Sub()
+                                       If whileRunning IsNot Nothing Then whileRunning() : whileRunning = Nothing
+                                       For Each openForm As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                                           If openForm.GetType().Name.Contains("MessageBox") Then openForm.Close() : closed += 1
+                                       Next
+                                   End Sub
+            timer.Start()
+            action()
+            timer.Stop()
+        End Using
+        Return closed
+    End Function
+End Class
