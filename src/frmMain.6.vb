@@ -97,8 +97,19 @@ Partial Public NotInheritable Class frmMain
 #Region "- Settings Configuration Functions -"
 
     Private Sub frmMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        ' The gimble's sliders and buttons travel with picGimble into whichever effect frame is
+        ' shown, since the template frame that the designer put them in stays hidden.
+        For Each gimbleControl As Control In New Control() {cmdGimbleType1, cmdGimbleType2, chkGimbleBypass, cmdGimbleStop, cmdGimblePause, cmdGimblePlay, labGimbleDbels, labGimblePcent, trkVerticalB, trkVerticalA, trkHorizontalB, trkHorizontalA}
+            gimbleControl.Location = gimbleControl.Location - New Size(picGimble.Location)
+            gimbleControl.Parent = picGimble
+        Next
         ' Reads the stored registration state without a dialog.
         findDistortion(False)
+    End Sub
+
+    Private Sub frmMain_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+        ' Stops the preview and removes its temporary files.
+        killPreviews()
     End Sub
 
     Private Sub findDistortion(ByVal intOvertones As Boolean)
