@@ -92,6 +92,456 @@ Partial Public NotInheritable Class frmMain
         End If
     End Sub
 
+    Private Sub frmMain_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("This is the main window. Hold the right mouse button on any control to find out what it does, and let go to close the help.", "Getting help...")
+        End If
+    End Sub
+    Private Sub frmMain_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub chkBatchSubs_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles chkBatchSubs.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("Tick this box to process the files in every sub-folder of your source folder too. The folder tree is rebuilt inside your destination folder.", "Include sub-folders...")
+        End If
+    End Sub
+    Private Sub chkBatchSubs_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles chkBatchSubs.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub cmdOpenFile_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles cmdOpenFile.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("Click here to choose the wave file you want to work on. Its details, levels and graphs are shown as soon as it's opened.", "Open your file...")
+        End If
+    End Sub
+    Private Sub cmdOpenFile_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles cmdOpenFile.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub cmdOpenFolder_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles cmdOpenFolder.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("Click here to choose the folder that holds the wave files you want to process in one go.", "Specify the source folder...")
+        End If
+    End Sub
+    Private Sub cmdOpenFolder_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles cmdOpenFolder.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub cmdProcess_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles cmdProcess.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("Click here to process your audio with the chosen effect and save the result to your destination.", "Process and save...")
+        End If
+    End Sub
+    Private Sub cmdProcess_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles cmdProcess.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub cmdSaveFileAs_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles cmdSaveFileAs.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("Click here to choose where your processed file will be saved, and under which name. Your source file is never overwritten.", "Save your file as...")
+        End If
+    End Sub
+    Private Sub cmdSaveFileAs_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles cmdSaveFileAs.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub cmdSaveFolder_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles cmdSaveFolder.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("Click here to choose the folder where your processed files, and copies of any other files, will be saved. It can't be inside your source folder.", "Choose the destination folder...")
+        End If
+    End Sub
+    Private Sub cmdSaveFolder_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles cmdSaveFolder.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub fraDstBitdepth_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles fraDstBitdepth.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("Choose the bit depth of your saved audio. More bits give a finer resolution, fewer bits a smaller file.", "Output bit depth...")
+        End If
+    End Sub
+    Private Sub fraDstBitdepth_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles fraDstBitdepth.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub fraDstChannels_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles fraDstChannels.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("Choose whether your saved audio is mono, stereo, or keeps the channels of your source.", "Output channels...")
+        End If
+    End Sub
+    Private Sub fraDstChannels_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles fraDstChannels.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub fraFileMode_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles fraFileMode.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("Work on one file at a time, or process every wave file in a folder with the same settings.", "File processing mode...")
+        End If
+    End Sub
+    Private Sub fraFileMode_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles fraFileMode.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub fraIfaceAmp_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles fraIfaceAmp.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("This amplifier makes your whole track louder or quieter by the amount you set.", "Amp interface...")
+        End If
+    End Sub
+    Private Sub fraIfaceAmp_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles fraIfaceAmp.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub fraIfaceLimit_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles fraIfaceLimit.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("This limiter holds the highest peaks of your audio under the ceiling you set.", "Limiter interface...")
+        End If
+    End Sub
+    Private Sub fraIfaceLimit_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles fraIfaceLimit.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub fraIfaceRMS_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles fraIfaceRMS.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("This targeter brings the average loudness of your audio to the level you set.", "Loudness target interface...")
+        End If
+    End Sub
+    Private Sub fraIfaceRMS_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles fraIfaceRMS.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub fraInterfaceSelect_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles fraInterfaceSelect.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("Choose the effect you want to use. Its controls appear on the right, with advice above them.", "Interface type...")
+        End If
+    End Sub
+    Private Sub fraInterfaceSelect_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles fraInterfaceSelect.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub fraSrcBitChanRate_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles fraSrcBitChanRate.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("These are the bit depth, the number of channels and the sample rate found in your source file.", "Detected depth, channels and rate...")
+        End If
+    End Sub
+    Private Sub fraSrcBitChanRate_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles fraSrcBitChanRate.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub fraSrcRMS_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles fraSrcRMS.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("These are the average levels, or RMS, of your source's left and right channels, in decibels and percent.", "Detected RMS...")
+        End If
+    End Sub
+    Private Sub fraSrcRMS_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles fraSrcRMS.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub fraSrcTime_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles fraSrcTime.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("This is the playing time of your source file in hours, minutes and seconds.", "Detected time...")
+        End If
+    End Sub
+    Private Sub fraSrcTime_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles fraSrcTime.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub labClickablePost_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles labClickablePost.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("Click here to see the details of this program and its version.", "About this program...")
+        End If
+    End Sub
+    Private Sub labDetBitdepth_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles labDetBitdepth.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("This is the number of bits in each sample of your source file.", "Detected bit depth...")
+        End If
+    End Sub
+    Private Sub labDetBitdepth_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles labDetBitdepth.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub labDetChannels_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles labDetChannels.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("This tells whether your source file is mono or stereo.", "Detected channels...")
+        End If
+    End Sub
+    Private Sub labDetChannels_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles labDetChannels.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub labDetLength_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles labDetLength.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("This is how long your source file plays for.", "Detected time...")
+        End If
+    End Sub
+    Private Sub labDetLength_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles labDetLength.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub labDetRate_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles labDetRate.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("This is the number of samples each second in your source file.", "Detected sample rate...")
+        End If
+    End Sub
+    Private Sub labDetRmsLeft_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles labDetRmsLeft.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("This is the average level, or RMS, of your source's left channel.", "Left channel RMS...")
+        End If
+    End Sub
+    Private Sub labDetRmsLeft_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles labDetRmsLeft.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub labDetRmsPos_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles labDetRmsPosLeft.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("This marker shows the average level of your source's left channel on the bar.", "Left channel RMS marker...")
+        End If
+    End Sub
+    Private Sub labOpenFile_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles labOpenFile.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("This is the file you're working on. Double-click it to hear it in your system's sound player.", "Your source file...")
+        End If
+    End Sub
+    Private Sub labOpenFile_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles labOpenFile.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub labOpenFolder_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles labOpenFolder.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("This is the folder whose wave files will be processed. Double-click it to open it.", "Your source folder...")
+        End If
+    End Sub
+    Private Sub labOpenFolder_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles labOpenFolder.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub labSaveFileAs_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles labSaveFileAs.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("This is where your processed file will be saved. Double-click it to hear it once it's processed.", "Your destination file...")
+        End If
+    End Sub
+    Private Sub labSaveFileAs_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles labSaveFileAs.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub labSaveFolder_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles labSaveFolder.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("This is the folder where your processed files will be saved. Double-click it to open it.", "Your destination folder...")
+        End If
+    End Sub
+    Private Sub labSaveFolder_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles labSaveFolder.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub picDetRms_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picDetRmsLeft.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("This bar is a scale of average levels, from silence on the left to very loud on the right.", "RMS scale...")
+        End If
+    End Sub
+    Private Sub prgFileProcess_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles prgFileProcess.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("As your file is processed, so this bar will increase.", "File progress...")
+        End If
+    End Sub
+    Private Sub prgFileProcess_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles prgFileProcess.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub prgScanRmsLeft_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles prgScanRmsLeft.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("As your source file is scanned for its levels, so this bar will increase.", "Scanning progress...")
+        End If
+    End Sub
+    Private Sub prgScanRmsLeft_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles prgScanRmsLeft.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub radChanSelectL_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radChanSelectL.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("Choose this to apply the effect to the left channel only.", "Left channel...")
+        End If
+    End Sub
+    Private Sub radChanSelectR_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radChanSelectR.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("Choose this to apply the effect to the right channel only.", "Right channel...")
+        End If
+    End Sub
+    Private Sub radChanSelectX_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radChanSelectX.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("Choose this to apply the effect to both channels.", "Both channels...")
+        End If
+    End Sub
+    Private Sub radFileBatch_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radFileBatch.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("Choose this to process every wave file in a folder with the same settings.", "Batch processing...")
+        End If
+    End Sub
+    Private Sub radFileBatch_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radFileBatch.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub radFileSingle_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radFileSingle.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("Choose this to work on one file, with previews of the effect before you save.", "Single file processing...")
+        End If
+    End Sub
+    Private Sub radFileSingle_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radFileSingle.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub radInterfaceAmp_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radInterfaceAmp.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("This interface makes your audio louder or quieter without clipping. Move the slider up for a louder track.", "Amplifier interface...")
+        End If
+    End Sub
+    Private Sub radInterfaceAmp_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radInterfaceAmp.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub radInterfaceExpander_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radInterfaceExpander.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("This interface turns down the quiet noise between the sounds you want to keep. Move the slider up to catch louder noise.", "Noise gate interface...")
+        End If
+    End Sub
+    Private Sub radInterfaceExpander_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radInterfaceExpander.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub radInterfaceLimiter_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radInterfaceLimiter.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("This interface holds the sudden spikes in your audio under a ceiling. Move the slider down for a tougher limit.", "Limiter interface...")
+        End If
+    End Sub
+    Private Sub radInterfaceLimiter_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radInterfaceLimiter.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub radInterfaceRMS_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radInterfaceRMS.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("This interface brings your audio to the average loudness you choose. Move the slider up for a louder track.", "Loudness target interface...")
+        End If
+    End Sub
+    Private Sub radInterfaceRMS_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radInterfaceRMS.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub radInterfaceReverb_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radInterfaceReverb.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("This interface places your audio in a room of its own. Move the slider up for a bigger, richer space.", "Reverb interface...")
+        End If
+    End Sub
+    Private Sub radInterfaceReverb_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radInterfaceReverb.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub radInterfaceWidth_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radInterfaceWidth.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("This interface widens or narrows your stereo picture. Move the slider up for a wider soundstage.", "Stereo width interface...")
+        End If
+    End Sub
+    Private Sub radInterfaceWidth_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radInterfaceWidth.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub radOutBit08_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radOutBit08.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("Save your audio with 8 bits in each sample, for small files of lower quality.", "8 bit output...")
+        End If
+    End Sub
+    Private Sub radOutBit08_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radOutBit08.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub radOutBit08dither_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radOutBit08dither.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("Save your audio with 8 bits in each sample, dithered so the quiet tails fade more smoothly.", "8 bit dithered output...")
+        End If
+    End Sub
+    Private Sub radOutBit08dither_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radOutBit08dither.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub radOutBit16_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radOutBit16.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("Save your audio with 16 bits in each sample, the quality of a CD.", "16 bit output...")
+        End If
+    End Sub
+    Private Sub radOutBit16_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radOutBit16.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub radOutBit24_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radOutBit24.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("Save your audio with 24 bits in each sample, for studio quality.", "24 bit output...")
+        End If
+    End Sub
+    Private Sub radOutBit24_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radOutBit24.MouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            revokeHelp()
+        End If
+    End Sub
+    Private Sub radOutBit32_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radOutBit32.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("Save your audio with 32 bits in each sample, for the finest resolution.", "32 bit output...")
+        End If
+    End Sub
+    Private Sub radOutBitSrc_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radOutBitSrc.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("Save your audio with the same bit depth as your source file.", "Source bit depth...")
+        End If
+    End Sub
+    Private Sub radOutCh1_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radOutCh1.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("Save your audio as mono, one channel.", "Mono output...")
+        End If
+    End Sub
+    Private Sub radOutCh2_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radOutCh2.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("Save your audio as stereo, two channels.", "Stereo output...")
+        End If
+    End Sub
+    Private Sub radOutChSrc_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles radOutChSrc.MouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            invokeHelp("Save your audio with the same channels as your source file.", "Source channels...")
+        End If
+    End Sub
 #End Region
 
 #Region "- Settings Configuration Functions -"
