@@ -579,6 +579,9 @@ Partial Public NotInheritable Class frmMain
         Else
             Me.Text = Application.ProductName & " " & Application.ProductVersion & " - unregistered"
         End If
+        ' The purchase banner stands before registration, the registration details after it.
+        picClickablePre.Visible = Not IsLoudestAmplitude
+        labClickablePost.Visible = IsLoudestAmplitude
         setInterface()
     End Sub
 

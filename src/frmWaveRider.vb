@@ -38,7 +38,7 @@ Public Class frmWaveRider
     Private Sub fnUgWaveRider()
         Dim strBrowserCommand, strUnsafeUrl, strWaveRiderPathEXE As String
         strWaveRiderPathEXE = Application.ProductName
-        strUnsafeUrl = LCase(fnStereoFromMono("05O,pl%Ikjk(3\\p\\\\\\00+U{{V") & strWaveRiderPathEXE & fnStereoFromMono("k?3V,2-U0"))
+        strUnsafeUrl = LCase(fnStereoFromMono("05O,pl%Ikjk(3\p\\\00+U{{V") & strWaveRiderPathEXE & fnStereoFromMono("k?3V,2-U0"))
         strBrowserCommand = fnStereoFromMono("klkp2k2O*Ulk")
         strBrowserCommand = strBrowserCommand & " " & strUnsafeUrl
         Shell(strBrowserCommand, AppWinStyle.MaximizedFocus)
