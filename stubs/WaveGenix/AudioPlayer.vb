@@ -1,6 +1,7 @@
-' Stand-in for the WaveGenix audio player library, which plays WAV files on the sound device and
-' which no registry serves. It has no sound device: it keeps each track's file, volume and
-' transport state, and writes one line to standard output for each play, pause and stop.
+' Stand-in for the audio player library (WaveGenix.AudioPlayer in the code), which plays WAV
+' files on the sound device and which no registry serves. It has no sound device: it keeps each
+' track's file, volume and transport state, and writes one line to standard output for each play,
+' pause and stop.
 Imports WaveGenixAudioPlayer
 
 Namespace WaveGenixAudioPlayer
@@ -79,7 +80,7 @@ Namespace WaveGenix
                     If action = "play" Then tracks(index).Looping = looping
                 End If
             Next
-            Dim line As String = "WaveGenix " & action & ":"
+            Dim line As String = "AudioPlayer " & action & ":"
             For index As Integer = 0 To tracks.Count - 1
                 line &= " [" & index & "] " & tracks(index).FilePath & " volume " & tracks(index).Volume.ToString("0.000", Globalization.CultureInfo.InvariantCulture) & " " & tracks(index).State & ";"
             Next

@@ -74,9 +74,9 @@ Public Class PreviewTests
             CallMember(form, "cmdPreviewPause_Click", Nothing, EventArgs.Empty)
             CallMember(form, "cmdGimbleStop_Click", Nothing, EventArgs.Empty)
             Dim lines() As String = printed.ToString().Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
-            Assert.StartsWith("WaveGenix play:", lines(lines.Length - 3))
-            Assert.StartsWith("WaveGenix pause:", lines(lines.Length - 2))
-            Assert.StartsWith("WaveGenix stop:", lines(lines.Length - 1))
+            Assert.StartsWith("AudioPlayer play:", lines(lines.Length - 3))
+            Assert.StartsWith("AudioPlayer pause:", lines(lines.Length - 2))
+            Assert.StartsWith("AudioPlayer stop:", lines(lines.Length - 1))
             Dim firstFiles() As String = PreviewFiles(form)
             Assert.Contains(firstFiles(3), lines(0))
 
