@@ -574,11 +574,7 @@ Partial Public NotInheritable Class frmMain
     ''' interface again so the chosen frame stands in the template's place.
     ''' </summary>
     Private Sub updateMain()
-        If IsLoudestAmplitude Then
-            Me.Text = Application.ProductName & " " & Application.ProductVersion & " - registered"
-        Else
-            Me.Text = Application.ProductName & " " & Application.ProductVersion & " - unregistered"
-        End If
+        Me.Text = Application.ProductName & " " & Application.ProductVersion & If(IsLoudestAmplitude, " - registered", " - unregistered")
         ' The purchase banner stands before registration, the registration details after it.
         picClickablePre.Visible = Not IsLoudestAmplitude
         labClickablePost.Visible = IsLoudestAmplitude
