@@ -13,6 +13,13 @@ Public Class ProcessingTests
         DialogCloser.Run(Sub() CallMember(form, "cmdProcess_Click", Nothing, EventArgs.Empty), whileRunning)
     End Sub
 
+    ''' <summary>Processes the opened source into the destination and reads back what was written.</summary>
+    Private Shared Function ProcessInto(form As Form, destination As String) As WavFile
+        CallMember(form, "AssignSaveFileAs", destination)
+        Process(form)
+        Return WavFile.Read(destination)
+    End Function
+
     ''' <summary>
     ''' The first frame that takes the channel choice and that this edition does not restrict to
     ''' lower quality output.
@@ -85,11 +92,8 @@ Public Class ProcessingTests
             For Each radioName As String In {"radInterfaceLimiter", "radInterfaceAmp", "radInterfaceRMS", "radInterfaceExpander", "radInterfaceTapeSim", "radInterfaceWidth", "radInterfaceReverb", "radInterfaceClipper", "radInterfaceDither"}
                 Check(form, radioName)
                 CallMember(form, "cmdGimbleType1_Click", Nothing, EventArgs.Empty)
-                Dim destination As String = Path.Combine(folder, radioName & ".wav")
-                CallMember(form, "AssignSaveFileAs", destination)
                 Dim restricted As Boolean = CBool(GetField(form, "intLoudestByteX"))
-                Process(form)
-                Dim result As WavFile = WavFile.Read(destination)
+                Dim result As WavFile = ProcessInto(form, Path.Combine(folder, radioName & ".wav"))
                 Assert.Equal(If(restricted, 8, 16), result.Bits)
                 Assert.Equal(2, result.Channels)
                 Assert.Equal(original.Seconds, result.Seconds, 2)
@@ -112,10 +116,7 @@ Public Class ProcessingTests
             For Each outputCase In cases
                 Check(form, outputCase.Item1(0))
                 Check(form, outputCase.Item1(1))
-                Dim destination As String = Path.Combine(folder, outputCase.Item1(0) & outputCase.Item1(1) & ".wav")
-                CallMember(form, "AssignSaveFileAs", destination)
-                Process(form)
-                Dim result As WavFile = WavFile.Read(destination)
+                Dim result As WavFile = ProcessInto(form, Path.Combine(folder, outputCase.Item1(0) & outputCase.Item1(1) & ".wav"))
                 Assert.Equal(outputCase.Item2, result.Bits)
                 Assert.Equal(outputCase.Item3, result.Channels)
             Next
@@ -124,10 +125,7 @@ Public Class ProcessingTests
             Check(form, "radOutBitSrc")
             Check(form, "radOutChSrc")
             Check(form, "radChanSelectL")
-            Dim leftOnly As String = Path.Combine(folder, "left.wav")
-            CallMember(form, "AssignSaveFileAs", leftOnly)
-            Process(form)
-            Dim processed As WavFile = WavFile.Read(leftOnly)
+            Dim processed As WavFile = ProcessInto(form, Path.Combine(folder, "left.wav"))
             Assert.True(WavFile.ChangedShare(original.Samples(0), processed.Samples(0), 16) > 0.5)
             Assert.True(WavFile.ChangedShare(original.Samples(1), processed.Samples(1), 16) < 0.25)
         Finally
