@@ -167,8 +167,9 @@ ErrorHandler:
         If bufferSeconds <= 0 Then
             Call fnBuff_BufferSeconds_Set()
         End If
-        ' A one-element reserve makes the first real chunk take the first branch.
-        If IsDimensioned(buffReserveShortA) = False Then ReDim buffReserveShortA(0)
+        ' A one-element reserve makes the first real chunk take the first branch, also for the
+        ' first chunk of a new file.
+        If IsDimensioned(buffReserveShortA) = False Or (PathSave <> "" And PathSave <> infoSave.hFilePath) Then ReDim buffReserveShortA(0)
 
         'Window the sample beginning.
         If UBound(buffReserveShortA) < UBound(Samples) Then
@@ -253,6 +254,7 @@ ErrorHandler:
                 'Therefore, save entire buffer to file and add new samples to the buffer.
                 'Likely a short file.
                 fnBuff_BufferPut_Mix = fnBuff_BufferPut(buffSecondHalf, PathSave, Bitdepth, Channels, SampleRate)
+                Exit Function
             End If
         End If
 
@@ -350,7 +352,7 @@ ErrorHandler:
                 info2.bSampleRate = info1.bSampleRate
                 info2.cSignificantBitsPerSample = info1.cSignificantBitsPerSample
                 If modWaveFile7.fnPutRamToFile(buff, info2, True, False, True) = False Then Exit Function
-            ElseIf iPosition < iEndPosition - iBuffBytes + 1 Then
+            ElseIf iPosition + iBuffBytes <= iEndPosition - iBuffBytes + 1 Then
                 'Write file.
                 If modWaveFile7.fnPutRamToFile(buff, info2, False, False, True) = False Then Exit Function
             Else

@@ -60,6 +60,7 @@ Public Class clsWaveImage7
         NewGraphics.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
         NewGraphics.SmoothingMode = Drawing2D.SmoothingMode.HighQuality
         NewGraphics.DrawImage(ScaledBitmap, 0, 0, ResizedBitmap.Width, ResizedBitmap.Height)
+        ScaledBitmap.Dispose()
 
         DestinationPictureBox.Image = ResizedBitmap
         DestinationPictureBox.Refresh()
@@ -117,6 +118,7 @@ L0:
         NewGraphics.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
         NewGraphics.SmoothingMode = Drawing2D.SmoothingMode.HighQuality
         NewGraphics.DrawImage(ScaledBitmap, 0, 0, ResizedBitmap.Width, ResizedBitmap.Height)
+        ScaledBitmap.Dispose()
 
         fnGfx_BmpFileToBmpRam = ResizedBitmap
 
@@ -152,9 +154,13 @@ L0:
         NewGraphics.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
         NewGraphics.SmoothingMode = Drawing2D.SmoothingMode.HighQuality
         NewGraphics.DrawImage(ScaledBitmap, 0, 0, ResizedBitmap.Width, ResizedBitmap.Height)
+        ScaledBitmap.Dispose()
 
+        ' The box's previous image is this method's own earlier copy, so it is released here.
+        Dim PreviousImage As System.Drawing.Image = DestinationPictureBox.Image
         DestinationPictureBox.Image = ResizedBitmap
         DestinationPictureBox.Refresh()
+        If PreviousImage IsNot Nothing Then PreviousImage.Dispose()
 
         NewGraphics.Dispose()
 
@@ -258,6 +264,8 @@ L0:
         End Select
 
         ScaledGraphics.Dispose()
+        ImageLarge.Dispose()
+        Graph.Dispose()
         Exit Sub
 
 L1:
@@ -441,11 +449,13 @@ L0:
             Next Column
         End If
 
+        NewGraphics.Dispose()
         NewGraphics = System.Drawing.Graphics.FromImage(BmpFinal)
         NewGraphics.DrawImage(SourceImageBitmapBack, 0, 0, BmpFinal.Width, BmpFinal.Height)
         ' The front is stretched to AddedWidth by AddedHeight, and parts past the back's edge are
         ' clipped.
         NewGraphics.DrawImage(BmpAdded, UpperLeftX, UpperLeftY, AddedWidth, AddedHeight)
+        BmpAdded.Dispose()
 
         fnGfx_BmpRamComposite = BmpFinal
 
@@ -729,7 +739,9 @@ L0:
         Dim DataCount As Integer = UBound(SourceData) + 1
         If DataCount < DestinationWidth Then
             'Upsample.
-            PointsPerPoint = 2 * CInt((DestinationWidth - DataCount) / DataCount)
+            ' At least one point is added between values, as when downsampling; 600 values for an
+            ' 800 wide plot would otherwise round to none.
+            PointsPerPoint = 2 * Math.Max(1, CInt((DestinationWidth - DataCount) / DataCount))
             DataSource = fnNum_Interpolate(SourceData, PointsPerPoint)
             ' Not MaximizeData becomes PulldownOnly. With MaximizeData True the highest value
             ' always reaches the top row; otherwise only series above 1 are scaled down.
@@ -832,7 +844,9 @@ L0:
             ' pixel: 375 rows become 188 (CInt rounds 187.5 to even) and then 376. The final
             ' resize uses the current size, so this shift does not reach the output.
             GraphHalf = fnGfx_BmpRamResize(Graph, 0.5, 0.5)
+            Graph.Dispose()
             Graph = fnGfx_BmpRamResize(GraphHalf, 2, 2)
+            GraphHalf.Dispose()
         End If
 
         If FlipImage Then
@@ -842,6 +856,7 @@ L0:
 
         'Resize down to actual...
         fnGfx_BmpRamPlot = fnGfx_BmpRamResize(Graph, DestinationWidth / Graph.Width, DestinationHeight / Graph.Height)
+        Graph.Dispose()
 
         Exit Function
 
@@ -1160,10 +1175,10 @@ L1:
             Next
         Next
 
-        ' The tail covers the last HalfPoints + 2 slots, starting on the final cosine point. The
-        ' array therefore ends with HalfPoints + 2 copies of the last source value. With a single
+        ' The tail covers the last HalfPoints + 1 slots, just after the final cosine point. The
+        ' array therefore ends with HalfPoints + 1 copies of the last source value. With a single
         ' source value, head and tail together fill the whole array.
-        For CurrentPoint = UBound(DestinationData) - HalfPoints - 1 To UBound(DestinationData)
+        For CurrentPoint = UBound(DestinationData) - HalfPoints To UBound(DestinationData)
             'End of array.
             DestinationData(CurrentPoint) = SourceData(UBound(SourceData))
         Next
@@ -1376,6 +1391,7 @@ L1:
         End If
         Encoder_Parameters.Param(0) = Encoder_Parameter
         BitmapResized.Save(ImageFilePath, Image_CodecInfo, Encoder_Parameters)
+        If ResizingNeeded Then BitmapResized.Dispose()
 
         Exit Sub
 

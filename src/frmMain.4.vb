@@ -24,10 +24,9 @@ Partial Public NotInheritable Class frmMain
             Else
                 rmpRoot = ""
             End If
-            ' A drive root such as "C:\" has no second backslash and yields an empty name.
-            ' That result, and any name of three characters or fewer including its backslash,
-            ' becomes "root_C_drive\".
-            If Len(rmpRoot) <= 3 Then rmpRoot = "root_" & Strings.Left(fpsRoot, 1) & "_drive\"
+            ' A drive root such as "C:\" has no second backslash and yields an empty name, which
+            ' becomes "root_C_drive\". A short folder name such as "CD\" is kept.
+            If Len(rmpRoot) <= 1 Then rmpRoot = "root_" & Strings.Left(fpsRoot, 1) & "_drive\"
             fpsSave = Trim(fpsSave)
             If Not Strings.Right(fpsSave, 1) = IO.Path.DirectorySeparatorChar Then fpsSave &= IO.Path.DirectorySeparatorChar
             fpsSave &= rmpRoot
@@ -212,6 +211,7 @@ batch_abort:
         ' In the abort path every reset step still runs even if one of them fails.
         On Error Resume Next
         interfacesEnabled(True)
+        trkParam.Value = Math.Min(Math.Max(CInt(intNbsUniverse), trkParam.Minimum), trkParam.Maximum)
         prgFolderProcess.Value = prgFolderProcess.Maximum
         prgFileProcess.Value = prgFileProcess.Maximum
         Cursor = Cursors.Default
@@ -334,6 +334,7 @@ batch_abort:
         If userCancel = True AndAlso My.Computer.FileSystem.FileExists(DestinationFilename) Then
             My.Computer.FileSystem.DeleteFile(DestinationFilename)
         End If
+        If IsLoudestAmplitude = False AndAlso userCancel = True Then DestinationFilename = matchingFilename
         If IsLoudestAmplitude = False AndAlso userCancel = False Then
             dblParameter = fnWrap_EqualizerInsert(Me, prgFileProcess, intLoudestSpeak, DestinationFilename, 882, 0.5, matchingFilename, _
                                                   DestinationBitdepth, DestinationChannels)

@@ -26,12 +26,12 @@ Partial Public NotInheritable Class frmMain
         Dim dblParamMid As Double
         Dim dblParamMax As Double
 
-        tmpProcessed = System.IO.Path.GetTempFileName & ".wav"
+        tmpProcessed = System.IO.Path.GetTempPath & System.IO.Path.GetRandomFileName & ".wav"
 
-        tmpWavSrcSegment = System.IO.Path.GetTempFileName & ".wav"
-        tmpWavDst1 = System.IO.Path.GetTempFileName & ".wav"
-        tmpWavDst2 = System.IO.Path.GetTempFileName & ".wav"
-        tmpWavDst3 = System.IO.Path.GetTempFileName & ".wav"
+        tmpWavSrcSegment = System.IO.Path.GetTempPath & System.IO.Path.GetRandomFileName & ".wav"
+        tmpWavDst1 = System.IO.Path.GetTempPath & System.IO.Path.GetRandomFileName & ".wav"
+        tmpWavDst2 = System.IO.Path.GetTempPath & System.IO.Path.GetRandomFileName & ".wav"
+        tmpWavDst3 = System.IO.Path.GetTempPath & System.IO.Path.GetRandomFileName & ".wav"
 
         setDstBitdepth()
         setDstChannels()

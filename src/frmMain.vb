@@ -94,11 +94,7 @@ Partial Public NotInheritable Class frmMain
     Private DestinationFilename As String
     Private DestinationBitdepth As Short
     Private DestinationChannels As Short
-    ''' <summary>
-    ''' This field is declared Short, while the source rate above is an Integer. Use the declared
-    ''' type when assigning between the two.
-    ''' </summary>
-    Private DestinationSamplerate As Short
+    Private DestinationSamplerate As Integer
     Private DestinationTimeSeconds As Double
     Private DestinationBpmLeft As Double
     Private DestinationBpmRight As Double

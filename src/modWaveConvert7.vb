@@ -168,7 +168,7 @@ ErrorHandler:
                     iDstSignIdx = 0
                     'Copy A Signed Source Value to two destine (2x)
 
-                    For iIdx As Integer = 0 To Buffer.ByteLength(srcBytes) - 1 Step 1
+                    For iIdx As Integer = 0 To iVal * iSrcMod - 1 Step 1
 
                         'Hold Source (Right Modification)
                         ', Carga Sin Signo
@@ -200,11 +200,11 @@ ErrorHandler:
 
                     'Check if Need to be Signed
                     'Not necessary, jut code Mirror of the Source Bytes
-                    System.Buffer.BlockCopy(srcBytes, 0, bSrc, 0, Buffer.ByteLength(srcBytes))
+                    System.Buffer.BlockCopy(srcBytes, 0, bSrc, 0, iVal * iSrcMod)
 
                 ' Takes bytes 1 and 2 of each 3-byte little-endian sample, which are the two most
-                ' significant, and drops byte 0 without rounding. The loop stops at UBound - 1 so
-                ' iIdx + 1 stays in range.
+                ' significant, and drops byte 0 without rounding. The loop stops two bytes before
+                ' the end of the last whole frame so iIdx + 1 stays in it.
                 Case enuBitDepth.c_24_Bit 'Integer 24-Bit Signed
 
                     '-----------------------
@@ -227,7 +227,7 @@ ErrorHandler:
                     iDstSignIdx = 0
 
                     'Copy A Signed Source Value to two destine (2x) Bytes
-                    For iIdx As Integer = 1 To UBound(srcBytes) - 1 Step 3
+                    For iIdx As Integer = 1 To iVal * iSrcMod - 2 Step 3
 
                         'Hold Source (Right Modification)
                         'Recibe Con-Signo
@@ -259,7 +259,7 @@ ErrorHandler:
                     iDstSignIdx = 0
 
                     'Copy the two higher order Source Bytes to two destine (2x) Bytes
-                    For iIdx As Integer = 2 To UBound(srcBytes) - 1 Step 4
+                    For iIdx As Integer = 2 To iVal * iSrcMod - 2 Step 4
 
                         'Hold Source (Right Modification)
                         bSrc(iDstSignIdx) = srcBytes(iIdx)

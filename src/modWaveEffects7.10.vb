@@ -261,7 +261,7 @@ ErrorHandler:
                         udtTemp.c_Factor.a_Percent = sngX
                         shtTemp = fnProcessDynamics(shtResult, udtTemp, intSampleRate)
 
-                        For ptr2 = 0 To UBound(shtResult) - 1 Step 2
+                        For ptr2 = 0 To UBound(shtResult)
                             shtResult(ptr2) = shtTemp(ptr2)
                         Next
                     End If
@@ -417,8 +417,8 @@ ErrorHandler:
             ' carry only dblOrigFract of the source.
             If intDelay < UBound(srcSamples) Then
                 For intPtr = intDelay To UBound(shtResult) - 1 Step 2
-                    shtLeftPos = srcSamples(intPtr - intDelay + 1) / 2
-                    shtRightPos = srcSamples(intPtr + 1 - intDelay + 1) / 2
+                    shtLeftPos = srcSamples(intPtr - intDelay) / 2
+                    shtRightPos = srcSamples(intPtr + 1 - intDelay) / 2
                     shtMid = shtLeftPos \ 2 + shtRightPos \ 2
                     shtMidNeg = -shtMid
 

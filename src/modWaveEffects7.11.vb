@@ -125,7 +125,8 @@ Partial Module modWaveEffects7
         intCalcLength = Math.Round(intSamples * dblPercent * 2, 0)
         If intCalcLength <= 0 Then intCalcLength = Math.Round(intSamples * dblDefaultPcentLength * 2, 0)
         If intCalcLength > intSamples Then intCalcLength = intSamples 'for extra safety
-        intIndexFrom = 2 + intIndexTo - intCalcLength
+        ' An odd length is shortened by one element so the fade starts on a left sample.
+        intIndexFrom = 2 + intIndexTo - intCalcLength + (intCalcLength Mod 2)
 
         dblAngle = 2 * Math.PI
         dblStep = 1 / intCalcLength

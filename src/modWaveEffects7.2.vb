@@ -152,7 +152,7 @@ Partial Module modWaveEffects7
       ElseIf dblCyclesNegs > dblCyclesPlus And dblCyclesNegs > dblCyclesZero And dblCyclesNegs > dblCyclesBoth Then
         yDominant = udtBumpStyle.d_TroughNeg
       ElseIf dblCyclesBoth > dblCyclesPlus And dblCyclesBoth > dblCyclesZero And dblCyclesBoth > dblCyclesNegs Then
-        yDominant = udtBumpStyle.d_TroughNeg
+        yDominant = udtBumpStyle.a_CyclePosNeg
       Else
         yDominant = udtBumpStyle.f_Unknown
       End If
@@ -333,7 +333,7 @@ RidiculousEnd:
     If iRateHz < 1 Then
       GoTo RidiculousEnd
     End If
-    ' Room for one entry per three samples. lngValleys gets a third of that.
+    ' Room for one entry per three samples.
     volBumps__ = (UBound(srcSamples) + 1) \ 3
     If volBumps__ < 1 Then
       GoTo RidiculousEnd
@@ -350,7 +350,9 @@ RidiculousEnd:
       GoTo RidiculousEnd
     End If
     Dim lngValleys() As Int32
-    ReDim lngValleys(volSlice)
+    ' A channel can have a flat-line edge on two of every three frames, so the list gets as
+    ' much room as the parts.
+    ReDim lngValleys(volBumps__)
     volValleys = -1
     '
     If fnIsReadyTableFloat() = False Then
@@ -416,10 +418,13 @@ RidiculousEnd:
           lngValleys(volValleys) = i
         End If
       End If
-      ' A change of sign between the previous and current sample closes the current part, and so
-      ' does the final frame.
-      If (yPosAscension < 0 And yZeroSpecialCase > -1) Or (yPosAscension > -1 And yZeroSpecialCase < 0) Or right = rightEnd Then
+      ' A change of sign between the previous and current sample closes the current part.
+      If (yPosAscension < 0 And yZeroSpecialCase > -1) Or (yPosAscension > -1 And yZeroSpecialCase < 0) Then
         With ptrStacking(i)
+          ' The previous sample is the last one of the closing part.
+          .b_xTo = right - 2
+          .f_yRms = .f_yRms + TableRms(yZeroSpecialCase + 32768)
+          If yZeroSpecialCase > peakLastKnown Or yZeroSpecialCase < yNegsDescension Then .c_xMaxMin = .b_xTo
           If .c_xMaxMin >= 0 + chan Then
             '
             slivers = ((.b_xTo - .a_xFrom) + 2.0#) / 2.0#
@@ -560,7 +565,7 @@ RidiculousEnd:
                 End If
               Next right
               If valleySlivers > 0 Then
-                .f_yRms = .f_yRms / valleySlivers
+                .f_yRms = Math.Sqrt(.f_yRms / valleySlivers)
                 .d_yAbsMax = TableFloat(srcSamples(.c_xMaxMin) + 32768)
                 If .f_yRms > 0 Then
                   valleysMeasured += 1

@@ -207,13 +207,13 @@ Partial Module modWaveEffects7
 					Else
 						'   Find the multiple of the BPM that is closest to a whole number
 						bestBpm = avgBpm
-						fraction = 1.0#
+						fraction = Math.Abs(avgBpm - Math.Round(avgBpm, 0))
 						minFraction = fraction
 						xBpm = 0.0#
 						multiplier = 1.0#
-						' Multiplier 1 stays unless a product is nearer to a whole number. For
-						' 63.3, ×3 = 189.9 (off by 0.1) wins. The first product above 480 is still
-						' tested.
+						' Multiplier 1 stays unless a product is nearer to a whole number, so 120
+						' stays 120. For 63.3, ×3 = 189.9 (off by 0.1) wins. The first product
+						' above 480 is still tested.
 						Do While xBpm <= 60 * 8
 							multiplier += 1
 							xBpm = avgBpm * multiplier
@@ -328,6 +328,8 @@ mErr:
 		' Reached by the early guards, by errors, or with no pips. Resume Next keeps the fallback
 		' itself from raising.
 		On Error Resume Next
+		'   A tiled array is cut back first, so the pip lands at the centre of the real items
+		If Flag Then ReDim Preserve uPeakItems(oldPeakCount)
 		'   Force the creation of one fractal on or near the center of the entire audio wave
 		j = UBound(uPeakItems) \ 2
 		uPeakItems(j).g_isFractal = True
@@ -415,7 +417,7 @@ mErr:
 			Next smpl
 			'   Count the changes in trend from negative to positive advancing by two channels
 			If first > 0 + selectChannel Then
-				For smpl = first + selectChannel To UBound(srcSamples) - (3 - selectChannel) Step 2
+				For smpl = first To UBound(srcSamples) - (3 - selectChannel) Step 2
 					If srcSamples(smpl) < 0 And srcSamples(smpl + 2) > 0 Then Counter += 1 : last = smpl
 				Next smpl
 			End If

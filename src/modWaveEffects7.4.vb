@@ -342,6 +342,7 @@ Partial Module modWaveEffects7
             'that was verified to be OK via BuildLengthMap:
             For J = 1 To UBound(uPeak)
               dblGain = 1
+              dblGainSaturation = 1
               If uPeak(J).d_yAbsMax <> 0 Then
                 'When a PCM16 sample = 0 on both channels, the signal has an amplitude
                 'of zero.

@@ -715,10 +715,7 @@ L1:
                                 '33% chance of change occurring
                                 If Rnd(1) < 0.333 Then
                                     dblFactor = currPks(j).c_Amplitude
-                                    ' Right-only mode uses a narrower range, 0.85 up to 1.
-                                    ' Strength 0.5 gives 0.925 here, against 0.875 for the right
-                                    ' pass in both-sides mode.
-                                    dblFactor = 0.85 + 0.15 * dblStrength
+                                    dblFactor = 0.75 + 0.25 * dblStrength
                                     For i = currPks(j).a_Index_From To currPks(j + 3).b_Index_To Step 2
                                         tmpSamples(i) *= dblFactor
                                     Next

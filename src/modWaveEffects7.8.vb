@@ -292,7 +292,7 @@ ErrorHandler:
                             ' Noise is added only to samples clear of these limits, which keeps
                             ' the sum within Short range. Samples near full scale get no noise.
                             intPositiveTest = dblPositiveMax - newSample
-                            intNegativeTest = dblNegativeMin + newSample
+                            intNegativeTest = dblNegativeMin - newSample
                             If uResults(j) < intPositiveTest Then
                                 If uResults(j) > intNegativeTest Then
                                     uResults(j) = uResults(j) + newSample
@@ -308,7 +308,7 @@ ErrorHandler:
                         For j = 0 To UBound(uResults) - 1 Step 2
                             newSample = Rnd(1) * intSampleRange - intFence
                             intPositiveTest = dblPositiveMax - newSample
-                            intNegativeTest = dblNegativeMin + newSample
+                            intNegativeTest = dblNegativeMin - newSample
                             If uResults(j) < intPositiveTest Then
                                 If uResults(j) > intNegativeTest Then
                                     uResults(j) = uResults(j) + newSample
@@ -320,7 +320,7 @@ ErrorHandler:
                         For j = 1 To UBound(uResults) Step 2
                             newSample = Rnd(1) * intSampleRange - intFence
                             intPositiveTest = dblPositiveMax - newSample
-                            intNegativeTest = dblNegativeMin + newSample
+                            intNegativeTest = dblNegativeMin - newSample
                             If uResults(j) < intPositiveTest Then
                                 If uResults(j) > intNegativeTest Then
                                     uResults(j) = uResults(j) + newSample
@@ -334,7 +334,7 @@ ErrorHandler:
                         For j = 1 To UBound(uResults) Step 2
                             newSample = Rnd(1) * intSampleRange - intFence
                             intPositiveTest = dblPositiveMax - newSample
-                            intNegativeTest = dblNegativeMin + newSample
+                            intNegativeTest = dblNegativeMin - newSample
                             If uResults(j) < intPositiveTest Then
                                 If uResults(j) > intNegativeTest Then
                                     uResults(j) = uResults(j) + newSample

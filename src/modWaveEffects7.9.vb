@@ -165,6 +165,8 @@ Partial Module modWaveEffects7
             ' second tap.
             MaxHistoryIndex = (FingerSpaceLeft + FingerSpaceRight) * 2
             MaxHistoryIndex = MaxHistoryIndex \ 2
+            ' The head loops below run up to this span, so it too must fit the buffer.
+            If MaxHistoryIndex >= UBound(BufferSrc) Then GoTo Dry
 
             FingerSpaceLeft = 0
             FingerSpaceRight = 0

@@ -248,7 +248,8 @@ ErrorHandler:
                 For n = 0 To UBound(srcSamples) - 1 Step 2  'only process the left channel
                     If srcSamples(n) > intHighest Then
                         intHighest = srcSamples(n)
-                    ElseIf srcSamples(n) < intLowest Then
+                    End If
+                    If srcSamples(n) < intLowest Then
                         intLowest = srcSamples(n)
                     End If
                 Next n
@@ -256,7 +257,8 @@ ErrorHandler:
                 For n = 0 To UBound(srcSamples)
                     If srcSamples(n) > intHighest Then
                         intHighest = srcSamples(n)
-                    ElseIf srcSamples(n) < intLowest Then
+                    End If
+                    If srcSamples(n) < intLowest Then
                         intLowest = srcSamples(n)
                     End If
                 Next n
@@ -264,7 +266,8 @@ ErrorHandler:
                 For n = 1 To UBound(srcSamples) Step 2   'only process the right channel
                     If srcSamples(n) > intHighest Then
                         intHighest = srcSamples(n)
-                    ElseIf srcSamples(n) < intLowest Then
+                    End If
+                    If srcSamples(n) < intLowest Then
                         intLowest = srcSamples(n)
                     End If
                 Next n
@@ -571,14 +574,15 @@ ErrorHandler:
         ElseIf nexe = 0 Then
             dstPoint(UBound(dstPoint) - 1 + first) = udtSampleDescription.c_ZeroFlatlining
             thiz = srcSamples(UBound(srcSamples) - 3 + first)
+            ' Here thiz is the sample before, so a positive one means the wave is falling.
             If thiz > 0 Then
-                dstPoint(UBound(dstPoint) - 1 + first) = udtSampleDescription.b_ZeroCrossingUpward
-                If booOnly3types = True Then dstPoint(UBound(dstPoint) - 1 + first) = udtSampleDescription.e_Negative
+                dstPoint(UBound(dstPoint) - 1 + first) = udtSampleDescription.d_ZeroCrossingDownward
+                If booOnly3types = True Then dstPoint(UBound(dstPoint) - 1 + first) = udtSampleDescription.a_Positive
             ElseIf thiz = 0 Then
                 dstPoint(UBound(dstPoint) - 1 + first) = udtSampleDescription.c_ZeroFlatlining
             Else
-                dstPoint(UBound(dstPoint) - 1 + first) = udtSampleDescription.d_ZeroCrossingDownward
-                If booOnly3types = True Then dstPoint(UBound(dstPoint) - 1 + first) = udtSampleDescription.a_Positive
+                dstPoint(UBound(dstPoint) - 1 + first) = udtSampleDescription.b_ZeroCrossingUpward
+                If booOnly3types = True Then dstPoint(UBound(dstPoint) - 1 + first) = udtSampleDescription.e_Negative
             End If
         Else
             dstPoint(UBound(dstPoint) - 1 + first) = udtSampleDescription.e_Negative

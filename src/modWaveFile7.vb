@@ -118,8 +118,8 @@ Module modWaveFile7
         FirstAudioByte = WavFileInfo.fFirstAudioByte
         LastAudioByte = WavFileInfo.fFirstAudioByte + WavFileInfo.gTotalAudioBytes - 1
         ' The range is taken before AudioByteFrom is converted, so it is the byte count the caller
-        ' asked for. For example, From = 1 and To = 1000 gives 1000.
-        AudioByteRange = AudioByteTo - AudioByteFrom + 1
+        ' asked for. For example, From = 1 (or -1, the first audio byte) and To = 1000 gives 1000.
+        AudioByteRange = AudioByteTo - If(AudioByteFrom < 0, 1, AudioByteFrom) + 1
 
         'convert AudioByteFrom and AudioByteTo to file positions within the audio bytes
 
@@ -360,7 +360,7 @@ err_fnGetFileInformation:
             ' For example, 3725.5 s gives m = 62 and s = 5.5, then h = 1 and m = 2, formatted as
             ' "1:02:05.5000".
             m = Int(s) \ 60
-            s = s - (m * 60)
+            s = Math.Round(s - (m * 60), 4)
             If s < 0 Then s = 0
 
             h = Int(m) \ 60
@@ -378,7 +378,7 @@ err_fnGetFileInformation:
                 ' The "00" prefix guarantees two characters before the decimal point for Mid$, and
                 ' "0000" pads the fraction to four digits. For example, 5.5 becomes "005.50000",
                 ' giving sec = "05" and fraction "5000".
-                msc = "00" & CStr(s)
+                msc = "00" & s.ToString(Globalization.CultureInfo.InvariantCulture)
                 If InStr(msc, ".") = 0 Then msc = msc & "."
                 msc = msc & "0000"
                 i = InStr(msc, ".")
@@ -770,9 +770,9 @@ err_fnGetFileHeader:
             If Padding > 0 Then
                 If ApplyZeroPadding = True Then
                     Loopings = Padding \ FileHeader.jBlockAlign
-                    ' Appends Padding Mod jBlockAlign zero bytes. For example, 10 audio bytes with
-                    ' a block align of 4 appends 2 zeros, making 12.
-                    Remainders = Padding Mod FileHeader.jBlockAlign
+                    ' Appends the zero bytes that complete the last block. For example, 9 audio
+                    ' bytes with a block align of 4 appends 3 zeros, making 12.
+                    Remainders = (FileHeader.jBlockAlign - Padding Mod FileHeader.jBlockAlign) Mod FileHeader.jBlockAlign
 
                     If Remainders > 0 Then
                         Filler = 0

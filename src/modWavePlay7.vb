@@ -9,9 +9,8 @@ Module modWavePlay7
 
         On Error GoTo err_fnSoundPlay
         Dim Temp4 As String
-        ' This check is case-sensitive and runs before LCase, so a name ending in ".WAV" is
-        ' rejected.
-        If Trim(Right(FilePath, 4)) <> ".wav" Then GoTo err_fnSoundPlay
+        ' The check ignores case, so a name ending in ".WAV" is accepted too.
+        If LCase(Trim(Right(FilePath, 4))) <> ".wav" Then GoTo err_fnSoundPlay
         Dim MyFileName = LCase(FilePath)
 
         Temp4 = "explorer.exe"

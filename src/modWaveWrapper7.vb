@@ -162,6 +162,7 @@ skipWrap:
 
 skipWrap:
         On Error Resume Next
+        If System.IO.File.Exists(FilesourceTemp) Then System.IO.File.Delete(FilesourceTemp)
         ParentForm.Cursor = Cursors.Default
         Return 0
     End Function

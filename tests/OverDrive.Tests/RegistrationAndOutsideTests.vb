@@ -63,6 +63,9 @@ Public Class RegistrationAndOutsideTests
         Try
             CallMember(form, "AssignOpenFile", source)
             Assert.Equal(source, ExplorerOpens(Sub() CallMember(form, "picSpkOpen_Click", Nothing, EventArgs.Empty)))
+            ' The extension may be written in capitals.
+            Dim capitals As String = Path.Combine(folder, "TAKE.WAV")
+            Assert.Equal(capitals.ToLower(), ExplorerOpens(Sub() _OverDrive.modWavePlay7.fnSoundPlay(capitals)))
 
             CType(Ctl(form, "radFileBatch"), RadioButton).Checked = True
             ' What cmdSaveFolder_Click does once its dialog returns the folder.
