@@ -194,9 +194,8 @@ Partial Public NotInheritable Class frmMain
                 saveFolder = TmpString
                 If saveFolder <> openFolder Then
                     ' InStr matches anywhere in the text, so any path containing the source path,
-                    ' including folders inside the source tree, is refused. With no source folder
-                    ' chosen yet there is nothing to be inside of.
-                    If openFolder = "" OrElse InStr(saveFolder, openFolder) <= 0 Then
+                    ' including folders inside the source tree, is refused.
+                    If InStr(saveFolder, openFolder) <= 0 Then
                         folPathSave = saveFolder
                         labSaveFolder.Text = "  " + trimmedString(folPathSave, 80, "[...]")
                         Call setControls()
