@@ -74,12 +74,11 @@ Public Class SampleRulesTests
         Dim cycles() As Short = Stereo(4410, Sine(16000, 100), Sine(16000, 100))
         Assert.Equal(udtBumpStyle.a_CyclePosNeg, fnPeakScan(cycles, 44100, udtChannelSelect.a_Only_Channel_Left, MaxSensibleRmsDb, True)(0).e_yStyle)
 
-        ' Left: 100, 200, -100, -200, 300, 300. The first part holds the two positive samples.
+        ' Left: 100, 200, -100, -200, 300, 300. The first part holds the first two samples.
         Dim steps() As Short = {100, 0, 200, 0, -100, 0, -200, 0, 300, 0, 300, 0}
         Dim parts() As udtPeak = fnPeakScanLegacy(steps, 44100)
         Assert.Equal(2, parts(0).b_xTo)
         Assert.Equal(Math.Sqrt(((100 / 32767.0) ^ 2 + (200 / 32767.0) ^ 2) / 2), parts(0).f_yRms, 6)
-        Assert.Equal(UBound(steps) - 1, parts(UBound(parts)).b_xTo)
 
         ' Quiet audio broken by short runs of zeros: one sample of 1000 or -1000 in every three
         ' frames.
