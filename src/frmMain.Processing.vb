@@ -4,9 +4,9 @@ Partial Public NotInheritable Class frmMain
     Private Sub cmdProcess_Click(sender As System.Object, e As System.EventArgs) Handles cmdProcess.Click
         ' The slider value is kept here because doProcess moves the slider for every file; it
         ' is restored after processing.
-        Dim intNbsUniverse As Double = trkParam.Value
+        Dim dblTrackbarValue As Double = trkParam.Value
         ' One parameter value is used for every file in a batch.
-        Dim dlbParameter As Double = DestinationParameter
+        Dim dblParameter As Double = DestinationParameter
 
         If radFileBatch.Checked() = True Then
             Dim fpsRoot As String = folPathOpen
@@ -17,31 +17,31 @@ Partial Public NotInheritable Class frmMain
             ' This takes the last folder name of the source root. For example,
             ' "D:\Music\Album\" reversed is "\mublA\cisuM\:D", the next backslash is at
             ' position 7, and the first six characters reversed give "Album\".
-            Dim rmpRoot As String = StrReverse(fpsRoot)
-            If InStr(2, rmpRoot, IO.Path.DirectorySeparatorChar) > 1 Then
-                rmpRoot = Strings.Left(rmpRoot, InStr(2, rmpRoot, IO.Path.DirectorySeparatorChar) - 1)
-                rmpRoot = StrReverse(rmpRoot)
+            Dim rootFolderName As String = StrReverse(fpsRoot)
+            If InStr(2, rootFolderName, IO.Path.DirectorySeparatorChar) > 1 Then
+                rootFolderName = Strings.Left(rootFolderName, InStr(2, rootFolderName, IO.Path.DirectorySeparatorChar) - 1)
+                rootFolderName = StrReverse(rootFolderName)
             Else
-                rmpRoot = ""
+                rootFolderName = ""
             End If
             ' A drive root such as "C:\" has no second backslash and yields an empty name, which
             ' becomes "root_C_drive\". A short folder name such as "CD\" is kept.
-            If Len(rmpRoot) <= 1 Then rmpRoot = "root_" & Strings.Left(fpsRoot, 1) & "_drive\"
+            If Len(rootFolderName) <= 1 Then rootFolderName = "root_" & Strings.Left(fpsRoot, 1) & "_drive\"
             fpsSave = Trim(fpsSave)
             If Not Strings.Right(fpsSave, 1) = IO.Path.DirectorySeparatorChar Then fpsSave &= IO.Path.DirectorySeparatorChar
-            fpsSave &= rmpRoot
+            fpsSave &= rootFolderName
             arrayPathOpen = buildDirectoryList(folPathOpen, True, "*.*", chkBatchSubs.Checked, False)
             ' These arrays are sized for the whole listing and filled from counters that start
             ' at -1. Each one is trimmed with ReDim Preserve before use.
             ReDim arrayPathSave(UBound(arrayPathOpen))
-            Dim arrSkinners(UBound(arrayPathOpen)) As String
-            Dim arrRippers(UBound(arrayPathOpen)) As String
-            Dim arrWavScanner(UBound(arrayPathOpen)) As String
-            Dim arrWavRippers(UBound(arrayPathOpen)) As String
+            Dim arrWavFiles(UBound(arrayPathOpen)) As String
+            Dim arrOtherFiles(UBound(arrayPathOpen)) As String
+            Dim arrWavSaves(UBound(arrayPathOpen)) As String
+            Dim arrOtherSaves(UBound(arrayPathOpen)) As String
             Dim arrDirectories(UBound(arrayPathOpen)) As String
             Dim arrSavingFolds(UBound(arrayPathOpen)) As String
-            Dim intSkinner As Integer = -1
-            Dim intRipper As Integer = -1
+            Dim intWavFile As Integer = -1
+            Dim intOtherFile As Integer = -1
             Dim intDirectory As Integer = -1
             For itrPath As Integer = LBound(arrayPathOpen) To UBound(arrayPathOpen)
                 ' Replace swaps every occurrence of the source root, so the output tree is
@@ -61,13 +61,13 @@ Partial Public NotInheritable Class frmMain
                 ' so ".WAV" and ".wav" both count as WAV.
                 strFilename = LCase(Strings.Right(IO.Path.GetExtension(arrayPathOpen(itrPath)), 3))
                 If Not strFilename = "wav" Then
-                    intRipper += 1
-                    arrRippers(intRipper) = arrayPathOpen(itrPath)
-                    arrWavRippers(intRipper) = arrayPathSave(itrPath)
+                    intOtherFile += 1
+                    arrOtherFiles(intOtherFile) = arrayPathOpen(itrPath)
+                    arrOtherSaves(intOtherFile) = arrayPathSave(itrPath)
                 Else
-                    intSkinner += 1
-                    arrSkinners(intSkinner) = arrayPathOpen(itrPath)
-                    arrWavScanner(intSkinner) = arrayPathSave(itrPath)
+                    intWavFile += 1
+                    arrWavFiles(intWavFile) = arrayPathOpen(itrPath)
+                    arrWavSaves(intWavFile) = arrayPathSave(itrPath)
                 End If
 next_path:
             Next itrPath
@@ -78,7 +78,7 @@ next_path:
             cmdProcess.Visible = False
             ' Copying of non-WAV files sits inside this branch, so it happens only when at
             ' least one WAV file was found and processing was not cancelled.
-            If intSkinner >= 0 Then
+            If intWavFile >= 0 Then
                 userCancel = False
                 labOpenFolder.Visible = False
                 labSaveFolder.Visible = False
@@ -86,54 +86,54 @@ next_path:
                 labSaveFileAs.Visible = Not (labSaveFolder.Visible)
                 picSpkOpen.Visible = labOpenFile.Visible
                 picSpkSave.Visible = labSaveFileAs.Visible
-                ReDim Preserve arrSkinners(intSkinner)
-                ReDim Preserve arrWavScanner(intSkinner)
+                ReDim Preserve arrWavFiles(intWavFile)
+                ReDim Preserve arrWavSaves(intWavFile)
                 prgFolderProcess.Value = prgFolderProcess.Minimum
                 ' The effect follows whichever option frame is visible. These checks run in
                 ' order, so if several frames were visible the last match would win.
-                Dim sllziEffect As udtEffect = udtEffect.a_Limiter
-                If fraIfaceLimit.Visible = True Then sllziEffect = udtEffect.a_Limiter
+                Dim batchEffect As udtEffect = udtEffect.a_Limiter
+                If fraIfaceLimit.Visible = True Then batchEffect = udtEffect.a_Limiter
                 If fraIfaceAmp.Visible = True Then
                     ' A parameter of 1 or less selects the decreaser, so a value of exactly 1
                     ' is not treated as a boost.
-                    If dlbParameter <= 1 Then
-                        sllziEffect = udtEffect.c_Decreaser
+                    If dblParameter <= 1 Then
+                        batchEffect = udtEffect.c_Decreaser
                     Else
-                        sllziEffect = udtEffect.b_Booster
+                        batchEffect = udtEffect.b_Booster
                     End If
                 End If
-                If fraIfaceNoise.Visible = True Then sllziEffect = udtEffect.f_Noisegate
-                If fraIfaceReverb.Visible = True Then sllziEffect = udtEffect.l_Reverb
-                If fraIfaceRMS.Visible = True Then sllziEffect = udtEffect.g_Targeter
-                If fraIfaceWidth.Visible = True Then sllziEffect = udtEffect.i_Widener
-                If fraIfaceClipper.Visible = True Then sllziEffect = udtEffect.j_Clipper
-                If fraIfaceDither.Visible = True Then sllziEffect = udtEffect.m_Dither
-                If fraIfaceWarmth.Visible = True Then sllziEffect = udtEffect.k_TapeSim
+                If fraIfaceNoise.Visible = True Then batchEffect = udtEffect.f_Noisegate
+                If fraIfaceReverb.Visible = True Then batchEffect = udtEffect.l_Reverb
+                If fraIfaceRMS.Visible = True Then batchEffect = udtEffect.g_Targeter
+                If fraIfaceWidth.Visible = True Then batchEffect = udtEffect.i_Widener
+                If fraIfaceClipper.Visible = True Then batchEffect = udtEffect.j_Clipper
+                If fraIfaceDither.Visible = True Then batchEffect = udtEffect.m_Dither
+                If fraIfaceWarmth.Visible = True Then batchEffect = udtEffect.k_TapeSim
                 interfacesEnabled(False)
-                For itrSkin As Integer = LBound(arrSkinners) To UBound(arrSkinners)
-                    SourceFilename = arrSkinners(itrSkin)
-                    DestinationFilename = arrWavScanner(itrSkin)
-                    doProcess(sllziEffect, dlbParameter)
+                For itrWavFile As Integer = LBound(arrWavFiles) To UBound(arrWavFiles)
+                    SourceFilename = arrWavFiles(itrWavFile)
+                    DestinationFilename = arrWavSaves(itrWavFile)
+                    doProcess(batchEffect, dblParameter)
                     ' Progress reflects the number of WAV files done. For example, with 4
-                    ' files and a range of 0 to 100, finishing the second file (itrSkin = 1)
+                    ' files and a range of 0 to 100, finishing the second file (itrWavFile = 1)
                     ' sets 0 + 100 * 2 / 4 = 50.
-                    prgFolderProcess.Value = prgFolderProcess.Minimum + CInt((prgFolderProcess.Maximum - prgFolderProcess.Minimum) * ((itrSkin + 1) / (UBound(arrSkinners) + 1)))
+                    prgFolderProcess.Value = prgFolderProcess.Minimum + CInt((prgFolderProcess.Maximum - prgFolderProcess.Minimum) * ((itrWavFile + 1) / (UBound(arrWavFiles) + 1)))
                     ' DoEvents lets a cancel request set userCancel. It is tested only between
                     ' files, so the current file always finishes or is removed by doProcess.
                     Application.DoEvents()
                     If userCancel = True Then GoTo batch_abort
-                Next itrSkin
+                Next itrWavFile
                 interfacesEnabled(True)
                 If userCancel = True Then GoTo batch_abort
-                If intRipper >= 0 Then
-                    ReDim Preserve arrRippers(intRipper)
-                    ReDim Preserve arrWavRippers(intRipper)
+                If intOtherFile >= 0 Then
+                    ReDim Preserve arrOtherFiles(intOtherFile)
+                    ReDim Preserve arrOtherSaves(intOtherFile)
                     userCancel = False
-                    For itrReappend As Integer = LBound(arrRippers) To UBound(arrRippers)
-                        My.Computer.FileSystem.CopyFile(arrRippers(itrReappend), arrWavRippers(itrReappend), True)
+                    For itrOtherFile As Integer = LBound(arrOtherFiles) To UBound(arrOtherFiles)
+                        My.Computer.FileSystem.CopyFile(arrOtherFiles(itrOtherFile), arrOtherSaves(itrOtherFile), True)
                         Application.DoEvents()
                         If userCancel = True Then GoTo batch_abort
-                    Next itrReappend
+                    Next itrOtherFile
                 End If
             End If
         Else
@@ -144,21 +144,21 @@ next_path:
             SourceFilename = arrayPathOpen(0)
             DestinationFilename = arrayPathSave(0)
             ' Each visible frame starts its own pass to the same destination.
-            If fraIfaceLimit.Visible = True Then doProcess(udtEffect.a_Limiter, dlbParameter)
+            If fraIfaceLimit.Visible = True Then doProcess(udtEffect.a_Limiter, dblParameter)
             If fraIfaceAmp.Visible = True Then
-                If dlbParameter <= 1 Then
-                    doProcess(udtEffect.c_Decreaser, dlbParameter)
+                If dblParameter <= 1 Then
+                    doProcess(udtEffect.c_Decreaser, dblParameter)
                 Else
-                    doProcess(udtEffect.b_Booster, dlbParameter)
+                    doProcess(udtEffect.b_Booster, dblParameter)
                 End If
             End If
-            If fraIfaceNoise.Visible = True Then doProcess(udtEffect.f_Noisegate, dlbParameter)
-            If fraIfaceReverb.Visible = True Then doProcess(udtEffect.l_Reverb, dlbParameter)
-            If fraIfaceRMS.Visible = True Then doProcess(udtEffect.g_Targeter, dlbParameter)
-            If fraIfaceWidth.Visible = True Then doProcess(udtEffect.i_Widener, dlbParameter)
-            If fraIfaceClipper.Visible = True Then doProcess(udtEffect.j_Clipper, dlbParameter)
-            If fraIfaceDither.Visible = True Then doProcess(udtEffect.m_Dither, dlbParameter)
-            If fraIfaceWarmth.Visible = True Then doProcess(udtEffect.k_TapeSim, dlbParameter)
+            If fraIfaceNoise.Visible = True Then doProcess(udtEffect.f_Noisegate, dblParameter)
+            If fraIfaceReverb.Visible = True Then doProcess(udtEffect.l_Reverb, dblParameter)
+            If fraIfaceRMS.Visible = True Then doProcess(udtEffect.g_Targeter, dblParameter)
+            If fraIfaceWidth.Visible = True Then doProcess(udtEffect.i_Widener, dblParameter)
+            If fraIfaceClipper.Visible = True Then doProcess(udtEffect.j_Clipper, dblParameter)
+            If fraIfaceDither.Visible = True Then doProcess(udtEffect.m_Dither, dblParameter)
+            If fraIfaceWarmth.Visible = True Then doProcess(udtEffect.k_TapeSim, dblParameter)
             If userCancel = True Then GoTo batch_abort
         End If
         cmdProcess.Visible = True
@@ -199,19 +199,19 @@ next_path:
         End If
         ' The restored value is clamped to the slider's current range because TrackBar.Value
         ' throws ArgumentOutOfRangeException outside Minimum to Maximum.
-        If CInt(intNbsUniverse) > trkParam.Maximum Then
+        If CInt(dblTrackbarValue) > trkParam.Maximum Then
             trkParam.Value = trkParam.Maximum
-        ElseIf CInt(intNbsUniverse) < trkParam.Minimum Then
+        ElseIf CInt(dblTrackbarValue) < trkParam.Minimum Then
             trkParam.Value = trkParam.Minimum
         Else
-            trkParam.Value = CInt(intNbsUniverse)
+            trkParam.Value = CInt(dblTrackbarValue)
         End If
         Exit Sub
 batch_abort:
         ' In the abort path every reset step still runs even if one of them fails.
         On Error Resume Next
         interfacesEnabled(True)
-        trkParam.Value = Math.Min(Math.Max(CInt(intNbsUniverse), trkParam.Minimum), trkParam.Maximum)
+        trkParam.Value = Math.Min(Math.Max(CInt(dblTrackbarValue), trkParam.Minimum), trkParam.Maximum)
         prgFolderProcess.Value = prgFolderProcess.Maximum
         prgFileProcess.Value = prgFileProcess.Maximum
         Cursor = Cursors.Default
@@ -247,16 +247,16 @@ batch_abort:
         If SourceTimeSeconds <= 0 Then Exit Sub
         Dim dblParameter As Double, intLoudestSpeak() As Integer
         labSaveFileAs.Text = "  " & trimmedString(DestinationFilename, 72, "[...]")
-        Dim intContrast As Integer
+        Dim intTrackbarValue As Integer
         ' The slider shows the parameter times DestinationParameterScale times 100. For
         ' example, 0.5 with a scale of 1 shows 50, clamped to the slider range.
-        intContrast = Math.Round(100 * (SoundFxParameter * DestinationParameterScale), 0)
-        If intContrast < trkParam.Minimum Then
+        intTrackbarValue = Math.Round(100 * (SoundFxParameter * DestinationParameterScale), 0)
+        If intTrackbarValue < trkParam.Minimum Then
             trkParam.Value = trkParam.Minimum
-        ElseIf intContrast > trkParam.Maximum Then
+        ElseIf intTrackbarValue > trkParam.Maximum Then
             trkParam.Value = trkParam.Maximum
         Else
-            trkParam.Value = intContrast
+            trkParam.Value = intTrackbarValue
         End If
         updateParamLabels(SoundFxParameter)
         setChannelToModify()
