@@ -37,32 +37,31 @@ Partial Public NotInheritable Class frmMain
                     Dim newRandomNumber As String = CStr(Math.Round((1 + Rnd(1)) * 500.0)) & CStr(Math.Round((1 + Rnd(1)) * 500.0))
                     ' Assumes a four-character extension such as ".wav", which is re-added from
                     ' the last four characters further down.
-                    Dim File2 As String = VB.Left(TmpString, Len(TmpString) - 4)
-                    If InStr(File2, "_") > 0 Then
-                        File2 = StrReverse(File2)
+                    Dim fileStem As String = VB.Left(TmpString, Len(TmpString) - 4)
+                    If InStr(fileStem, "_") > 0 Then
+                        fileStem = StrReverse(fileStem)
                         ' In the reversed name, the first underscore is the last underscore of the
                         ' original name.
-                        Dim HiTis As Int32 = InStr(File2, "_")
-                        If HiTis > 1 Then
-                            Dim test As String = StrReverse(VB.Left(File2, HiTis - 1))
+                        Dim underscorePos As Int32 = InStr(fileStem, "_")
+                        If underscorePos > 1 Then
+                            Dim lastSegment As String = StrReverse(VB.Left(fileStem, underscorePos - 1))
                             ' A last segment of at least 14 characters that starts with the
                             ' current four-digit year is treated as an earlier stamp and dropped,
                             ' so repeated renames do not stack stamps.
-                            If Len(test) >= 14 AndAlso VB.Left(test, 4) = Mid(DateString, 7, 4) Then
-                                File2 = VB.Right(File2, Len(File2) - HiTis)
+                            If Len(lastSegment) >= 14 AndAlso VB.Left(lastSegment, 4) = Mid(DateString, 7, 4) Then
+                                fileStem = VB.Right(fileStem, Len(fileStem) - underscorePos)
                             End If
                         End If
-                        File2 = StrReverse(File2)
+                        fileStem = StrReverse(fileStem)
                     End If
-                    Dim newFile2 As String = VB.Right(TmpString, 4)
+                    Dim fileExtension As String = VB.Right(TmpString, 4)
                     Dim newStamp As String = DateString & "," & TimeString
                     ' DateString is MM-dd-yyyy and TimeString is HH:mm:ss; these Mid picks reorder
                     ' them to the 14-digit yyyyMMddHHmmss that the year check relies on.
                     newStamp = Mid(newStamp, 7, 4) & VB.Left(newStamp, 2) & Mid(newStamp, 4, 2) & Mid(newStamp, 12, 2) & Mid(newStamp, 15, 2) & Mid(newStamp, 18, 2)
                     ' The stamp plus the random digits make a segment of at least 14 characters,
                     ' so a later rename recognises and replaces it.
-                    Dim newFone As String = File2 & "_" & newStamp & newRandomNumber & newFile2
-                    AssignSaveFileAs(newFone)
+                    AssignSaveFileAs(fileStem & "_" & newStamp & newRandomNumber & fileExtension)
                 End If
 
                 ' Reselecting the same source keeps its cached analysis; a new source stops
@@ -113,20 +112,20 @@ Partial Public NotInheritable Class frmMain
                     Dim newRandomNumber As String = CStr(Math.Round((1 + Rnd(1)) * 500.0)) & CStr(Math.Round((1 + Rnd(1)) * 500.0))
                     Dim newStamp As String = DateString & "," & TimeString
                     newStamp = Mid(newStamp, 7, 4) & VB.Left(newStamp, 2) & Mid(newStamp, 4, 2) & Mid(newStamp, 12, 2) & Mid(newStamp, 15, 2) & Mid(newStamp, 18, 2)
-                    Dim File2 As String = VB.Left(TmpString, Len(TmpString) - 4)
-                    If InStr(File2, "_") > 0 Then
-                        File2 = StrReverse(File2)
-                        Dim HiTis As Int32 = InStr(File2, "_")
-                        If HiTis > 1 Then
-                            Dim test As String = StrReverse(VB.Left(File2, HiTis - 1))
-                            If Len(test) >= 14 AndAlso VB.Left(test, 4) = Mid(DateString, 7, 4) Then
-                                File2 = VB.Right(File2, Len(File2) - HiTis)
+                    Dim fileStem As String = VB.Left(TmpString, Len(TmpString) - 4)
+                    If InStr(fileStem, "_") > 0 Then
+                        fileStem = StrReverse(fileStem)
+                        Dim underscorePos As Int32 = InStr(fileStem, "_")
+                        If underscorePos > 1 Then
+                            Dim lastSegment As String = StrReverse(VB.Left(fileStem, underscorePos - 1))
+                            If Len(lastSegment) >= 14 AndAlso VB.Left(lastSegment, 4) = Mid(DateString, 7, 4) Then
+                                fileStem = VB.Right(fileStem, Len(fileStem) - underscorePos)
                             End If
                         End If
-                        File2 = StrReverse(File2)
+                        fileStem = StrReverse(fileStem)
                     End If
-                    Dim newFile2 As String = VB.Right(TmpString, 4)
-                    TmpString = File2 & "_" & newStamp & newRandomNumber & newFile2
+                    Dim fileExtension As String = VB.Right(TmpString, 4)
+                    TmpString = fileStem & "_" & newStamp & newRandomNumber & fileExtension
                 End If
                 ReDim arrayPathSave(0)
                 arrayPathSave(0) = TmpString
@@ -269,33 +268,33 @@ Partial Public NotInheritable Class frmMain
             End If
         Else
             ' Include sub directories:
-            Dim Arr7 As String()
-            Arr7 = buildDirectoryList(SrcFolder, False, "*.*", IncludeSubfolders, False)
-            Dim DirCo As Int32
+            Dim arrFolders As String()
+            arrFolders = buildDirectoryList(SrcFolder, False, "*.*", IncludeSubfolders, False)
+            Dim dirCount As Int32
 
-            ' Starting at -1 makes DirCo equal UBound(Arr7) only when every entry existed or was
+            ' Starting at -1 makes dirCount equal UBound(arrFolders) only when every entry existed or was
             ' created; empty entries are not counted and cause a mismatch.
-            DirCo = -1
-            For I = 0 To UBound(Arr7)
-                If Arr7(I) <> "" Then
+            dirCount = -1
+            For I = 0 To UBound(arrFolders)
+                If arrFolders(I) <> "" Then
                     ' Replace swaps every occurrence of SrcFolder in the entry, not only the
                     ' leading one.
-                    S = Replace(Arr7(I), SrcFolder, DstFolder)
+                    S = Replace(arrFolders(I), SrcFolder, DstFolder)
                     If My.Computer.FileSystem.DirectoryExists(S) Then
                         ' Folder already there...
-                        DirCo += 1
+                        dirCount += 1
                     Else
                         ' Attempt to create folder...
                         My.Computer.FileSystem.CreateDirectory(S)
                         If My.Computer.FileSystem.DirectoryExists(S) Then
                             ' Creation was successful.
-                            DirCo += 1
+                            dirCount += 1
                         End If
                     End If
                 End If
             Next
 
-            If DirCo = UBound(Arr7) Then
+            If dirCount = UBound(arrFolders) Then
                 ' Successfully created!
                 Exit Sub
             End If

@@ -8,16 +8,12 @@ Module modWavePlay7
         'the file is passed to explorer.exe, which opens it with the program registered for wav files
 
         On Error GoTo err_fnSoundPlay
-        Dim Temp4 As String
         ' The check ignores case, so a name ending in ".WAV" is accepted too.
         If LCase(Trim(Right(FilePath, 4))) <> ".wav" Then GoTo err_fnSoundPlay
-        Dim MyFileName = LCase(FilePath)
 
-        Temp4 = "explorer.exe"
         'the file name is quoted so that paths with spaces stay one argument
-        Temp4 = Temp4 & " """ & MyFileName & """"
         ' Wait = False returns at once without waiting for the player.
-        Shell(Temp4, vbMaximizedFocus, False)
+        Shell("explorer.exe """ & LCase(FilePath) & """", vbMaximizedFocus, False)
 
         fnSoundPlay = True
         Exit Function
