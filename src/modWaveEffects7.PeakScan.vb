@@ -8,14 +8,14 @@ Partial Module modWaveEffects7
   'MAXIMUM RMS VOLUME IN DB
 
   Public Function fnPeakScan(ByRef srcSamples() As Int16, ByVal iRateHz As Int32, ByVal uChannelToScan As udtChannelSelect, Optional ByVal dLoudestRmsDb As Double = 0, Optional ByVal includeCycles As Boolean = True) As udtPeak()
-    On Error GoTo RidiculousEnd
+    On Error GoTo DefaultEnd
 
     Dim lngChan As Int32
     Dim ptrOriginalDescriptions() As udtSampleDescription
 
     ptrOriginalDescriptions = fnDescribeSamples(srcSamples, uChannelToScan, True)
     If UBound(ptrOriginalDescriptions) < 1 Then
-      GoTo RidiculousEnd
+      GoTo DefaultEnd
     End If
 
     'VALIDATE
@@ -42,20 +42,20 @@ Partial Module modWaveEffects7
     End If
     'SCOUT
     Dim lngCount As Int32
-    Dim lngSon As Int32
+    Dim lngIndex As Int32
     lngCount = 0
     ' Samples are interleaved, so stepping by 2 from lngChan stays on one channel. The end bound
-    ' keeps lngSon + 2 inside the array: with UBound 9, left stops at 6 comparing with 8, and
+    ' keeps lngIndex + 2 inside the array: with UBound 9, left stops at 6 comparing with 8, and
     ' right stops at 7 comparing with 9.
-    For lngSon = lngChan To UBound(srcSamples) - 3 + lngChan Step 2
-      If ptrOriginalDescriptions(lngSon) <> ptrOriginalDescriptions(lngSon + 2) Then
+    For lngIndex = lngChan To UBound(srcSamples) - 3 + lngChan Step 2
+      If ptrOriginalDescriptions(lngIndex) <> ptrOriginalDescriptions(lngIndex + 2) Then
         lngCount += 1
       End If
     Next
     ' Without a single change of description there is nothing to split, and the single default
     ' entry is returned.
     If lngCount < 1 Then
-      GoTo RidiculousEnd
+      GoTo DefaultEnd
     End If
     Dim ptrStacking() As udtPeak
     Dim llCountPeaks As Int32
@@ -160,14 +160,14 @@ Partial Module modWaveEffects7
 
     'CHECK THAT THE RMS TABLE HAS BEEN PROPERLY LOADED
     If fnIsReadyTableRms() = False Then
-      GoTo RidiculousEnd
+      GoTo DefaultEnd
     End If
     Dim ml As Int32
     Dim volSpot As Int32
     Dim volHypothetical As Double
     Dim volAbsMaxAllPeaks As Double
     Dim xSpotAllPeaks As Int32
-    Dim RmsLowerIssueWhy As Double
+    Dim rmsSum As Double
     Dim rmsDenom As Double
     Dim rmsLoud As Double
     Dim rmsCount As Int32
@@ -180,7 +180,7 @@ Partial Module modWaveEffects7
     xSpotAllPeaks = ptrStacking(1).a_xFrom
     For llCountPeaks = 1 To UBound(ptrStacking)
       rmsCount = 0
-      RmsLowerIssueWhy = 0
+      rmsSum = 0
       rmsLoud = 0
       ml = ptrStacking(llCountPeaks).a_xFrom
       For volSpot = ptrStacking(llCountPeaks).a_xFrom To ptrStacking(llCountPeaks).b_xTo Step 2
@@ -191,7 +191,7 @@ Partial Module modWaveEffects7
           ' averaged and then square-rooted, so they act as squared levels.
           volHypothetical = TableRms(srcSamples(volSpot) + 32768)
           rmsCount += 1
-          RmsLowerIssueWhy += volHypothetical
+          rmsSum += volHypothetical
           If volHypothetical > rmsLoud Then
             rmsLoud = volHypothetical
             ml = volSpot
@@ -200,11 +200,11 @@ Partial Module modWaveEffects7
       Next volSpot
       If rmsCount > 0 Then
         '
-        ptrStacking(llCountPeaks).f_yRms = Math.Sqrt(RmsLowerIssueWhy / rmsCount)
+        ptrStacking(llCountPeaks).f_yRms = Math.Sqrt(rmsSum / rmsCount)
         ptrStacking(llCountPeaks).c_xMaxMin = ml
         ptrStacking(llCountPeaks).d_yAbsMax = Math.Sqrt(rmsLoud)
         '
-        rmsDenom += RmsLowerIssueWhy
+        rmsDenom += rmsSum
         rmsCountAll += rmsCount
         If ptrStacking(llCountPeaks).d_yAbsMax > volAbsMaxAllPeaks Then
           volAbsMaxAllPeaks = ptrStacking(llCountPeaks).d_yAbsMax
@@ -217,10 +217,7 @@ Partial Module modWaveEffects7
       End If
     Next llCountPeaks
     '
-    Dim miSmoothenFactor As Int32
-    '
-    miSmoothenFactor = 2
-    fnFractals(ptrStacking, iRateHz, miSmoothenFactor)
+    fnFractals(ptrStacking, iRateHz, 2)
 
     'THE FIRST ENTRY HOLDS THE SUMMARY
     With ptrStacking(0)
@@ -242,19 +239,19 @@ Partial Module modWaveEffects7
       '
       .h_avgBpm = 240
       If UBound(ptrStacking) > 0 Then
-        Dim lngPi As Int32
-        Dim dblBpmAvgPi As Double
-        lngPi = 0
-        dblBpmAvgPi = 0
+        Dim lngBpmCount As Int32
+        Dim dblBpmSum As Double
+        lngBpmCount = 0
+        dblBpmSum = 0
         For llCountPeaks = 1 To UBound(ptrStacking)
           ' Only part tempos between 30 and 300 count. If none do, the summary keeps 240.
           If ptrStacking(llCountPeaks).h_avgBpm > 30 And ptrStacking(llCountPeaks).h_avgBpm < 300 Then
-            lngPi += 1
-            dblBpmAvgPi += ptrStacking(llCountPeaks).h_avgBpm
+            lngBpmCount += 1
+            dblBpmSum += ptrStacking(llCountPeaks).h_avgBpm
           End If
         Next llCountPeaks
-        If lngPi > 0 Then
-          .h_avgBpm = dblBpmAvgPi / lngPi
+        If lngBpmCount > 0 Then
+          .h_avgBpm = dblBpmSum / lngBpmCount
         End If
       End If
       '
@@ -282,7 +279,7 @@ Partial Module modWaveEffects7
     '
     Return ptrStacking
     '
-RidiculousEnd:
+DefaultEnd:
     ' Any failure or early exit returns one entry spanning the whole channel, with gain 1 in both
     ' directions.
     On Error Resume Next
@@ -316,30 +313,30 @@ RidiculousEnd:
   ''' as non-negative. It also records the parts that begin or end on a flat line of zeros.
   ''' </summary>
   Public Function fnPeakScanLegacy(ByRef srcSamples() As Int16, ByVal iRateHz As Int32, Optional ByVal uChannelToScan As udtChannelSelect = udtChannelSelect.a_Only_Channel_Left) As udtPeak()
-    On Error GoTo RidiculousEnd
+    On Error GoTo DefaultEnd
     '
     Dim ptrStacking(1) As udtPeak
     Dim ptrReturn() As udtPeak
     '
     Dim i As Int32
-    Dim volBumps__ As Int32
+    Dim volBumps As Int32
     Dim slivers As Double
     Dim valleySlivers As Double
     valleySlivers = 0.0#
     slivers = 0.0#
     If UBound(srcSamples) + 1 < 3 Then
-      GoTo RidiculousEnd
+      GoTo DefaultEnd
     End If
     If iRateHz < 1 Then
-      GoTo RidiculousEnd
+      GoTo DefaultEnd
     End If
     ' Room for one entry per three samples.
-    volBumps__ = (UBound(srcSamples) + 1) \ 3
-    If volBumps__ < 1 Then
-      GoTo RidiculousEnd
+    volBumps = (UBound(srcSamples) + 1) \ 3
+    If volBumps < 1 Then
+      GoTo DefaultEnd
     End If
     '
-    ReDim ptrStacking(volBumps__)
+    ReDim ptrStacking(volBumps)
     i = 0
     '
     Dim volSlice As Int32
@@ -347,18 +344,18 @@ RidiculousEnd:
     '
     volSlice = (UBound(ptrStacking) + 1) \ 3
     If volSlice < 1 Then
-      GoTo RidiculousEnd
+      GoTo DefaultEnd
     End If
     Dim lngValleys() As Int32
     ' A channel can have a flat-line edge on two of every three frames, so the list gets as
     ' much room as the parts.
-    ReDim lngValleys(volBumps__)
+    ReDim lngValleys(volBumps)
     volValleys = -1
     '
     If fnIsReadyTableFloat() = False Then
-      GoTo RidiculousEnd
+      GoTo DefaultEnd
     ElseIf fnIsReadyTableRms() = False Then
-      GoTo RidiculousEnd
+      GoTo DefaultEnd
     End If
     '
     Dim chan As Int32
@@ -382,7 +379,7 @@ RidiculousEnd:
     Dim yNegsDescension As Int16
     Dim yPosAscension As Int16
     Dim yZeroSpecialCase As Int16
-    Dim nextInt16000 As Int16
+    Dim yNext As Int16
     peakLastKnown = -1
     yNegsDescension = 0
     Dim offSet As Boolean
@@ -400,15 +397,15 @@ RidiculousEnd:
         'ZERO-SPECIAL CONDITION CAPTURE
         If yZeroSpecialCase = 0 Then
           If right + 2 <= UBound(srcSamples) Then
-            nextInt16000 = srcSamples(right + 2)
-            If nextInt16000 <> 0 Then
+            yNext = srcSamples(right + 2)
+            If yNext <> 0 Then
               '...flat-line end
               offSet = True
             End If
           End If
         ElseIf right + 2 <= UBound(srcSamples) Then
-          nextInt16000 = srcSamples(right + 2)
-          If nextInt16000 = 0 Then
+          yNext = srcSamples(right + 2)
+          If yNext = 0 Then
             '...flat-line start
             offSet = True
           End If
@@ -497,7 +494,7 @@ RidiculousEnd:
 
     '======================================================
     If i < 0 Then
-      GoTo RidiculousEnd
+      GoTo DefaultEnd
     End If
     ReDim Preserve ptrStacking(i)
     If volValleys >= 0 Then
@@ -521,15 +518,15 @@ RidiculousEnd:
           For right = valleyFrom To valleyTo Step 2
             yZeroSpecialCase = srcSamples(right - 2)
             yPosAscension = srcSamples(right)
-            nextInt16000 = srcSamples(right + 2)
+            yNext = srcSamples(right + 2)
             ' Only the first flat-line edge found is trimmed. Zeros at the start move the start
             ' past them, and zeros at the end move the end before them.
-            If yZeroSpecialCase = 0 And yPosAscension = 0 And Not (nextInt16000 = 0) Then
+            If yZeroSpecialCase = 0 And yPosAscension = 0 And Not (yNext = 0) Then
               ptrStacking(lngValleys(volValleys)).a_xFrom = right + 2
               valleyFound = True
               Exit For
             End If
-            If Not (yZeroSpecialCase = 0) And (yPosAscension = 0 And nextInt16000 = 0) Then
+            If Not (yZeroSpecialCase = 0) And (yPosAscension = 0 And yNext = 0) Then
               ptrStacking(lngValleys(volValleys)).b_xTo = right - 2
               valleyFound = True
               Exit For
@@ -577,12 +574,10 @@ RidiculousEnd:
       Next volValleys
     End If
     '
-    Dim miSmoothenFactor As Int32
-    miSmoothenFactor = 2
-    fnFractals(ptrStacking, iRateHz, miSmoothenFactor)
+    fnFractals(ptrStacking, iRateHz, 2)
     Return ptrStacking
     '
-RidiculousEnd:
+DefaultEnd:
     On Error Resume Next
     '
     ReDim ptrReturn(0)
