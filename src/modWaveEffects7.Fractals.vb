@@ -23,7 +23,7 @@ Partial Module modWaveEffects7
 		If iChannels < 1 Then GoTo mErr
 
 		Dim durationSeconds As Double
-		Dim Flag As Boolean = False
+		Dim isTiled As Boolean = False
 
 		Dim oldPeakCount As Integer = UBound(uPeakItems)
 		Dim newPeakCount As Integer = 0
@@ -65,7 +65,7 @@ Partial Module modWaveEffects7
 
 		If durationSeconds < 60 Then
 			'   The pattern must be repeated 1 cycle.
-			Flag = True
+			isTiled = True
 			' The Integer assignment rounds to even: 10 s gives 60/40 = 1.5, so sets = 2 and the
 			' array doubles; 50 s gives 0.75, so sets = 1.
 			sets = 60 / (30 + durationSeconds)
@@ -261,7 +261,7 @@ Partial Module modWaveEffects7
 			Loop
 
 			'   Restore the original size of the peak array
-			If Flag Then ReDim Preserve uPeakItems(oldPeakCount)
+			If isTiled Then ReDim Preserve uPeakItems(oldPeakCount)
 
 			'   FILTER OUT IF THERE ARE TOO MANY OR TOO FEW PIPS IN THE SONG
 
@@ -329,7 +329,7 @@ mErr:
 		' itself from raising.
 		On Error Resume Next
 		'   A tiled array is cut back first, so the pip lands at the centre of the real items
-		If Flag Then ReDim Preserve uPeakItems(oldPeakCount)
+		If isTiled Then ReDim Preserve uPeakItems(oldPeakCount)
 		'   Force the creation of one fractal on or near the center of the entire audio wave
 		j = UBound(uPeakItems) \ 2
 		uPeakItems(j).g_isFractal = True

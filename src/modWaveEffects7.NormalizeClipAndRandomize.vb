@@ -278,9 +278,9 @@ L2:
             ' channel is rescanned after blending and scaled by reference / new f_yRms through
             ' fnVolumeChangeModified. Example: reference 0.4 and new 0.5 give a factor of 0.8.
             If addHarmonicWarmth = True Then
-                Dim pylOut() As udtPeak
-                pylOut = fnPeakScan(outSamples, intSampleRate, udtChannelSelect.a_Only_Channel_Left, MaxSensibleRmsDb, False)
-                dblStartingVolumeFactor_left = pylOut(0).f_yRms
+                Dim peaksLeft() As udtPeak
+                peaksLeft = fnPeakScan(outSamples, intSampleRate, udtChannelSelect.a_Only_Channel_Left, MaxSensibleRmsDb, False)
+                dblStartingVolumeFactor_left = peaksLeft(0).f_yRms
                 dblCurr_VolumeFactor_Left = 1
                 If dblStartingVolumeFactor_left > 0 Then
                     dblCurr_VolumeFactor_Left = dblPointBLeftFactor / dblStartingVolumeFactor_left
@@ -293,11 +293,11 @@ L2:
                         Next
                     End If
                 End If
-                Dim pylRight() As udtPeak
+                Dim peaksRight() As udtPeak
                 ' This scan sees the left channel already corrected. outLeft is reused to hold the
                 ' right result, and only odd indices are taken from it.
-                pylRight = fnPeakScan(outSamples, intSampleRate, udtChannelSelect.b_Only_Channel_Right, MaxSensibleRmsDb, False)
-                dblStartingVolumeFactor_right = pylRight(0).f_yRms
+                peaksRight = fnPeakScan(outSamples, intSampleRate, udtChannelSelect.b_Only_Channel_Right, MaxSensibleRmsDb, False)
+                dblStartingVolumeFactor_right = peaksRight(0).f_yRms
                 dblCurr_VolumeFactor_Right = 1
                 If dblStartingVolumeFactor_right > 0 Then
                     dblCurr_VolumeFactor_Right = dblPointBRightFactor / dblStartingVolumeFactor_right
@@ -318,7 +318,7 @@ L0:
 
     ''' <summary>
     ''' Older clipping. Each wave of a channel is clipped to dblFraction of its own max and min,
-    ''' then multiplied by Bday. The result is blended with the source by dblStrength, and the
+    ''' then multiplied by dblMakeupGain. The result is blended with the source by dblStrength, and the
     ''' channel's RMS is then restored through fnProcessDynamics. Works on a copy. Errors or an
     ''' unknown uChannels return a one-element array holding 0.
     ''' </summary>
@@ -330,7 +330,7 @@ L0:
         Dim dblFraction As Double = 0.333
         Const LIMITER_THRESHOLD As Double = 0.99
         Dim f_yRmsAfter As Double
-        Dim Bday As Double
+        Dim dblMakeupGain As Double
         Dim dblUnevenFactor As Double
         Dim intCurr As Integer
         Dim maxVal As Short
@@ -354,18 +354,18 @@ L0:
         ElseIf dblStrength > 1 Then
             Return outSamples
         Else
-            ' The clamp keeps dblFraction within 0.01..0.99, so Bday below stays between 1 and 99.
-            ' With 0.333, Bday = 0.99 / 0.333, about 2.973.
+            ' The clamp keeps dblFraction within 0.01..0.99, so dblMakeupGain below stays between 1 and 99.
+            ' With 0.333, dblMakeupGain = 0.99 / 0.333, about 2.973.
             If dblFraction < (0.01) Then
                 dblFraction = (0.01)
             End If
             If dblFraction > (0.99) Then
                 dblFraction = (0.99)
             End If
-            ' Multiplying a clipped sample by Bday lifts the clip ceiling back to 0.99 of the
+            ' Multiplying a clipped sample by dblMakeupGain lifts the clip ceiling back to 0.99 of the
             ' wave's own peak. Example: d_Amp_Max 30000 clips at 9990, which becomes 29700.
             ' Samples below the ceiling are raised too: 5000 becomes about 14865.
-            Bday = LIMITER_THRESHOLD / dblFraction
+            dblMakeupGain = LIMITER_THRESHOLD / dblFraction
             dblUnevenFactor = 1 - dblStrength
             Select Case uChannels
                 Case udtLxR.a_LeftOnly
@@ -377,7 +377,7 @@ L0:
                     If dblPointBLeft > 0 Then
                         currPks = fnCrossingsWavewise(outSamples, udtChannelSelect.a_Only_Channel_Left)
                         ' A single entry is handled as no split into waves. The whole channel is
-                        ' clipped against full scale, 10911 and -10912, which Bday lifts to about
+                        ' clipped against full scale, 10911 and -10912, which dblMakeupGain lifts to about
                         ' 32438 and -32441. The entry's own index range is ignored.
                         If UBound(currPks) = 0 Then
                             maxVal = 32767 * dblFraction
@@ -388,7 +388,7 @@ L0:
                                 ElseIf outSamples(intCurr) < minVal Then
                                     outSamples(intCurr) = minVal
                                 End If
-                                outSamples(intCurr) = outSamples(intCurr) * Bday
+                                outSamples(intCurr) = outSamples(intCurr) * dblMakeupGain
                             Next
                         Else
                             For i As Integer = 0 To UBound(currPks)
@@ -400,7 +400,7 @@ L0:
                                     ElseIf outSamples(intCurr) < minVal Then
                                         outSamples(intCurr) = minVal
                                     End If
-                                    outSamples(intCurr) = outSamples(intCurr) * Bday
+                                    outSamples(intCurr) = outSamples(intCurr) * dblMakeupGain
                                 Next
                             Next
                         End If
@@ -452,7 +452,7 @@ L0:
                                 ElseIf outSamples(intCurr) < minVal Then
                                     outSamples(intCurr) = minVal
                                 End If
-                                outSamples(intCurr) = outSamples(intCurr) * Bday
+                                outSamples(intCurr) = outSamples(intCurr) * dblMakeupGain
                             Next
                         Else
                             For i As Integer = 0 To UBound(currPks)
@@ -464,7 +464,7 @@ L0:
                                     ElseIf outSamples(intCurr) < minVal Then
                                         outSamples(intCurr) = minVal
                                     End If
-                                    outSamples(intCurr) = outSamples(intCurr) * Bday
+                                    outSamples(intCurr) = outSamples(intCurr) * dblMakeupGain
                                 Next
                             Next
                         End If
@@ -515,7 +515,7 @@ L0:
                                 ElseIf outSamples(intCurr) < minVal Then
                                     outSamples(intCurr) = minVal
                                 End If
-                                outSamples(intCurr) = outSamples(intCurr) * Bday
+                                outSamples(intCurr) = outSamples(intCurr) * dblMakeupGain
                             Next
                         Else
                             For i As Integer = 0 To UBound(currPks)
@@ -527,7 +527,7 @@ L0:
                                     ElseIf outSamples(intCurr) < minVal Then
                                         outSamples(intCurr) = minVal
                                     End If
-                                    outSamples(intCurr) = outSamples(intCurr) * Bday
+                                    outSamples(intCurr) = outSamples(intCurr) * dblMakeupGain
                                 Next
                             Next
                         End If
@@ -574,7 +574,7 @@ L0:
                                 ElseIf outSamples(intCurr) < minVal Then
                                     outSamples(intCurr) = minVal
                                 End If
-                                outSamples(intCurr) = outSamples(intCurr) * Bday
+                                outSamples(intCurr) = outSamples(intCurr) * dblMakeupGain
                             Next
                         Else
                             For i As Integer = 0 To UBound(currPks)
@@ -586,7 +586,7 @@ L0:
                                     ElseIf outSamples(intCurr) < minVal Then
                                         outSamples(intCurr) = minVal
                                     End If
-                                    outSamples(intCurr) = outSamples(intCurr) * Bday
+                                    outSamples(intCurr) = outSamples(intCurr) * dblMakeupGain
                                 Next
                             Next
                         End If

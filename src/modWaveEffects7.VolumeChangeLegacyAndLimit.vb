@@ -24,7 +24,7 @@ Partial Module modWaveEffects7
         Dim dblChunks As Double
         Dim rTotal As Double
         Dim sngFactor As Double
-        Dim sngTrash As Short
+        Dim sngFloor As Short
         Dim sngCeiling As Short
 
         ii = UBound(srcSamples) + 1
@@ -415,7 +415,7 @@ Partial Module modWaveEffects7
 
                 Dim tempValue As Integer
                 sngCeiling = 32439
-                sngTrash = -32440
+                sngFloor = -32440
                 ' There is no Case Else here, so an unknown channel value returns the unchanged
                 ' copy, whereas the protected branch fails on it.
                 Select Case uChannels
@@ -428,8 +428,8 @@ Partial Module modWaveEffects7
                             tempValue = tempValue * dblFactor
                             If tempValue > sngCeiling Then
                                 dstSamples(i) = sngCeiling
-                            ElseIf tempValue < sngTrash Then
-                                dstSamples(i) = sngTrash
+                            ElseIf tempValue < sngFloor Then
+                                dstSamples(i) = sngFloor
                             Else
                                 dstSamples(i) = tempValue
                             End If
@@ -442,8 +442,8 @@ Partial Module modWaveEffects7
 
                             If tempValue > sngCeiling Then
                                 dstSamples(i) = sngCeiling
-                            ElseIf tempValue < sngTrash Then
-                                dstSamples(i) = sngTrash
+                            ElseIf tempValue < sngFloor Then
+                                dstSamples(i) = sngFloor
                             Else
                                 dstSamples(i) = tempValue
                             End If
@@ -455,8 +455,8 @@ Partial Module modWaveEffects7
                             tempValue = tempValue * dblFactor
                             If tempValue > sngCeiling Then
                                 dstSamples(i) = sngCeiling
-                            ElseIf tempValue < sngTrash Then
-                                dstSamples(i) = sngTrash
+                            ElseIf tempValue < sngFloor Then
+                                dstSamples(i) = sngFloor
                             Else
                                 dstSamples(i) = tempValue
                             End If
