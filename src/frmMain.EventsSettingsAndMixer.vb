@@ -685,9 +685,7 @@ Partial Public NotInheritable Class frmMain
         Dim conVolEffMin As Double
         Dim conVolEffMed As Double
         Dim conVolEffMax As Double
-        Dim chkBypassChecked As Boolean
-        chkBypassChecked = chkBypass.Checked
-        If chkBypassChecked Then
+        If chkBypass.Checked Then
             conVolEffMin = 0.0
             conVolEffMed = 0.0
             conVolEffMax = 0.0

@@ -344,28 +344,28 @@ batch_abort:
     End Sub
 
     Private Sub applyProcessing(ByVal SrcPath As String, ByVal EffectType As udtEffect, ByVal EffectParameter As Double, ByVal DstPath As String, ByVal DstDepth As Int16, ByVal DstChanns As Int16, ByRef ProgressStatus As System.Windows.Forms.ProgressBar)
-        Dim boolReturn As Double
+        Dim dblReturn As Double
         Select Case EffectType
             Case udtEffect.a_Limiter
-                boolReturn = fnWrap_VolumeLimit(Me, ProgressStatus, SrcPath, SelectedChannel, _
+                dblReturn = fnWrap_VolumeLimit(Me, ProgressStatus, SrcPath, SelectedChannel, _
                     EffectParameter, DstPath, DstDepth, DstChanns, 10)
             Case udtEffect.b_Booster
-                boolReturn = fnWrap_VolumeBoost(Me, ProgressStatus, SrcPath, SelectedChannel, _
+                dblReturn = fnWrap_VolumeBoost(Me, ProgressStatus, SrcPath, SelectedChannel, _
                     EffectParameter, DstPath, DstDepth, DstChanns, 10)
             Case udtEffect.c_Decreaser
-                boolReturn = fnWrap_VolumeDecrease(Me, ProgressStatus, SrcPath, SelectedChannel, _
+                dblReturn = fnWrap_VolumeDecrease(Me, ProgressStatus, SrcPath, SelectedChannel, _
                     EffectParameter, DstPath, DstDepth, DstChanns, 10)
             Case udtEffect.d_Increaser
-                boolReturn = fnWrap_VolumeIncrease(Me, ProgressStatus, SrcPath, SelectedChannel, _
+                dblReturn = fnWrap_VolumeIncrease(Me, ProgressStatus, SrcPath, SelectedChannel, _
                     EffectParameter, DstPath, DstDepth, DstChanns, 10)
             Case udtEffect.e_Compressor
-                boolReturn = fnWrap_VolumeCompress(Me, ProgressStatus, SrcPath, SelectedChannel, _
+                dblReturn = fnWrap_VolumeCompress(Me, ProgressStatus, SrcPath, SelectedChannel, _
                     EffectParameter, DstPath, DstDepth, DstChanns, 30)
             Case udtEffect.f_Noisegate
-                boolReturn = fnWrap_VolumeNoisegate(Me, ProgressStatus, SrcPath, SelectedChannel, _
+                dblReturn = fnWrap_VolumeNoisegate(Me, ProgressStatus, SrcPath, SelectedChannel, _
                     EffectParameter, DstPath, DstDepth, DstChanns, 0.25)
             Case udtEffect.g_Targeter
-                boolReturn = fnWrap_VolumeTarget(Me, ProgressStatus, SrcPath, SelectedChannel, _
+                dblReturn = fnWrap_VolumeTarget(Me, ProgressStatus, SrcPath, SelectedChannel, _
                     EffectParameter, DstPath, DstDepth, DstChanns, 30)
             Case udtEffect.h_Normalizer
                 Dim pkmChannel As Double
@@ -386,29 +386,29 @@ batch_abort:
                 If pkmChannel > 0 Then pkmVolume = nomVolume / pkmChannel
                 EffectParameter = pkmVolume
                 If pkmVolume > 1 Then
-                    boolReturn = fnWrap_VolumeIncrease(Me, ProgressStatus, SrcPath, SelectedChannel, _
+                    dblReturn = fnWrap_VolumeIncrease(Me, ProgressStatus, SrcPath, SelectedChannel, _
                         EffectParameter, DstPath, DstDepth, DstChanns, 10)
                 Else
-                    boolReturn = fnWrap_VolumeDecrease(Me, ProgressStatus, SrcPath, SelectedChannel, _
+                    dblReturn = fnWrap_VolumeDecrease(Me, ProgressStatus, SrcPath, SelectedChannel, _
                         EffectParameter, DstPath, DstDepth, DstChanns, 10)
                 End If
             Case udtEffect.i_Widener
                 ' The widener and the reverb are not passed SelectedChannel; they always act
                 ' on both channels.
-                boolReturn = fnWrap_StereoWidth(Me, ProgressStatus, SrcPath, SourceBpmLeft, SourceBpmRight, False, _
+                dblReturn = fnWrap_StereoWidth(Me, ProgressStatus, SrcPath, SourceBpmLeft, SourceBpmRight, False, _
                     EffectParameter, DstPath, DstDepth, DstChanns, 30, False)
             Case udtEffect.j_Clipper
-                boolReturn = fnWrap_VolumeClip(Me, ProgressStatus, SrcPath, SelectedChannel, _
+                dblReturn = fnWrap_VolumeClip(Me, ProgressStatus, SrcPath, SelectedChannel, _
                     EffectParameter, DstPath, DstDepth, DstChanns, 3)
             Case udtEffect.k_TapeSim
-                boolReturn = fnWrap_AnalogueTape(Me, ProgressStatus, SrcPath, SelectedChannel, _
+                dblReturn = fnWrap_AnalogueTape(Me, ProgressStatus, SrcPath, SelectedChannel, _
                     EffectParameter, DstPath, DstDepth, DstChanns, 3)
             Case udtEffect.l_Reverb
-                boolReturn = fnWrap_Reverb(Me, ProgressStatus, SrcPath, 0, _
+                dblReturn = fnWrap_Reverb(Me, ProgressStatus, SrcPath, 0, _
                     EffectParameter, SourceBpmLeft, SourceBpmRight, False, _
                     DstPath, DstDepth, DstChanns, 30)
             Case udtEffect.m_Dither
-                boolReturn = fnWrap_VolumeDither(Me, ProgressStatus, SrcPath, SelectedChannel, _
+                dblReturn = fnWrap_VolumeDither(Me, ProgressStatus, SrcPath, SelectedChannel, _
                     EffectParameter, DstPath, DstDepth, DstChanns, 2)
         End Select
     End Sub
