@@ -564,8 +564,8 @@ L1:
 
         On Error GoTo L0
 
-        Dim BlindColor As System.Drawing.Color
-        Dim BmpBlind As System.Drawing.Bitmap
+        Dim BlankColor As System.Drawing.Color
+        Dim BmpBlank As System.Drawing.Bitmap
         Dim Column As Integer
         Dim Row As Integer
 
@@ -574,16 +574,16 @@ L1:
         If DestinationHeight < 1 Then DestinationHeight = 1
         If DestinationHeight > 32767 Then DestinationHeight = 32767
 
-        BmpBlind = New Bitmap(DestinationWidth, DestinationHeight)
-        BlindColor = Color.FromArgb(255, DestinationColorRed, DestinationColorGreen, DestinationColorBlue)
+        BmpBlank = New Bitmap(DestinationWidth, DestinationHeight)
+        BlankColor = Color.FromArgb(255, DestinationColorRed, DestinationColorGreen, DestinationColorBlue)
 
-        For Column = 0 To BmpBlind.Width - 1
-            For Row = 0 To BmpBlind.Height - 1
-                BmpBlind.SetPixel(Column, Row, BlindColor)
+        For Column = 0 To BmpBlank.Width - 1
+            For Row = 0 To BmpBlank.Height - 1
+                BmpBlank.SetPixel(Column, Row, BlankColor)
             Next
         Next
 
-        Return BmpBlind
+        Return BmpBlank
 
 L0:
         On Error Resume Next
