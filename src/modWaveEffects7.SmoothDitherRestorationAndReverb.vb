@@ -258,13 +258,13 @@ ErrorHandler:
         ReDim uResults(UBound(srcSamples))
         Buffer.BlockCopy(srcSamples, 0, uResults, 0, Buffer.ByteLength(srcSamples))
 
-        Const uPeakTest As Double = 96.875
+        Const dblPeakPercent As Double = 96.875
 
-        Dim dblPositiveMax As Short
+        Dim shtPositiveMax As Short
         ' 96.875% of full scale gives 31743 on the positive side and -31744 on the negative side.
-        dblPositiveMax = Math.Round(32767 * (uPeakTest / 100), 0)
-        Dim dblNegativeMin As Short
-        dblNegativeMin = Math.Round(-32768 * (uPeakTest / 100), 0)
+        shtPositiveMax = Math.Round(32767 * (dblPeakPercent / 100), 0)
+        Dim shtNegativeMin As Short
+        shtNegativeMin = Math.Round(-32768 * (dblPeakPercent / 100), 0)
 
         Dim newSample As Short
         Dim intPositiveTest As Short
@@ -291,8 +291,8 @@ ErrorHandler:
                             newSample = Rnd(1) * intSampleRange - intFence
                             ' Noise is added only to samples clear of these limits, which keeps
                             ' the sum within Short range. Samples near full scale get no noise.
-                            intPositiveTest = dblPositiveMax - newSample
-                            intNegativeTest = dblNegativeMin - newSample
+                            intPositiveTest = shtPositiveMax - newSample
+                            intNegativeTest = shtNegativeMin - newSample
                             If uResults(j) < intPositiveTest Then
                                 If uResults(j) > intNegativeTest Then
                                     uResults(j) = uResults(j) + newSample
@@ -307,8 +307,8 @@ ErrorHandler:
 
                         For j = 0 To UBound(uResults) - 1 Step 2
                             newSample = Rnd(1) * intSampleRange - intFence
-                            intPositiveTest = dblPositiveMax - newSample
-                            intNegativeTest = dblNegativeMin - newSample
+                            intPositiveTest = shtPositiveMax - newSample
+                            intNegativeTest = shtNegativeMin - newSample
                             If uResults(j) < intPositiveTest Then
                                 If uResults(j) > intNegativeTest Then
                                     uResults(j) = uResults(j) + newSample
@@ -319,8 +319,8 @@ ErrorHandler:
 
                         For j = 1 To UBound(uResults) Step 2
                             newSample = Rnd(1) * intSampleRange - intFence
-                            intPositiveTest = dblPositiveMax - newSample
-                            intNegativeTest = dblNegativeMin - newSample
+                            intPositiveTest = shtPositiveMax - newSample
+                            intNegativeTest = shtNegativeMin - newSample
                             If uResults(j) < intPositiveTest Then
                                 If uResults(j) > intNegativeTest Then
                                     uResults(j) = uResults(j) + newSample
@@ -333,8 +333,8 @@ ErrorHandler:
 
                         For j = 1 To UBound(uResults) Step 2
                             newSample = Rnd(1) * intSampleRange - intFence
-                            intPositiveTest = dblPositiveMax - newSample
-                            intNegativeTest = dblNegativeMin - newSample
+                            intPositiveTest = shtPositiveMax - newSample
+                            intNegativeTest = shtNegativeMin - newSample
                             If uResults(j) < intPositiveTest Then
                                 If uResults(j) > intNegativeTest Then
                                     uResults(j) = uResults(j) + newSample

@@ -65,20 +65,20 @@ ErrorHandler:
     Private Function fnIsReadyTableFactor() As Boolean
         On Error GoTo ErrorHandler
         Dim n As Integer
-        Const dblWild As Double = 31 / 32
-        If TableFactor(&HFFFF) = dblWild Then
+        Const dblFullScaleFactor As Double = 31 / 32
+        If TableFactor(&HFFFF) = dblFullScaleFactor Then
             Return True
         End If
-        TableFactor(0) = dblWild
+        TableFactor(0) = dblFullScaleFactor
         For n = 0 To 32767
-            TableFactor(n) = dblWild / ((n - 32768) / -32768) 'these low negative numbers actually go all the way to 1
+            TableFactor(n) = dblFullScaleFactor / ((n - 32768) / -32768) 'these low negative numbers actually go all the way to 1
         Next n
         ' Sample 0 is set to 0 so there is no division by zero.
         TableFactor(32768) = 0
         For n = 32769 To 65535
-            TableFactor(n) = dblWild / ((n - 32768) / 32767)
+            TableFactor(n) = dblFullScaleFactor / ((n - 32768) / 32767)
         Next n
-        TableFactor(&HFFFF) = dblWild
+        TableFactor(&HFFFF) = dblFullScaleFactor
         Return True
 ErrorHandler:
         On Error Resume Next
